@@ -1,0 +1,29 @@
+Namespace Events
+    Public Class VB6ByrefIntegerEventDispatcher
+        Inherits VB6EventDispatcherBase
+
+        'event handler for value changes in a control array.
+        Public Delegate Sub [ArrayEventHandler](ByRef index As Short, ByRef value As Integer)
+
+
+        Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+        End Sub
+
+        'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.
+        Public Sub EventHandler(ByRef value As Integer)
+            ' Boxed so handlers can change the value, then copied back after DispatchEvent
+            ' returns.
+            Dim parameters As [Object]() = New [Object]() {value}
+            Interceptor.DispatchEvent(parameters)
+            value = CInt(parameters(0))
+        End Sub
+
+        'Raise event as an extender.
+        Public Shared Sub Raise(sender As IVB6Component, eventName As String, ByRef value As Integer)
+            Dim parameters As [Object]() = New [Object]() {value}
+            VB6Utils.DispatchEvent(sender, eventName, parameters)
+            ' CInt throws if a handler leaves a value outside the Integer range.
+            value = CInt(parameters(0))
+        End Sub
+    End Class
+End Namespace

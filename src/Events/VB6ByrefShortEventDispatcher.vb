@@ -1,0 +1,29 @@
+Namespace Events
+    Public Class VB6ByrefShortEventDispatcher
+        Inherits VB6EventDispatcherBase
+
+        'event handler for value changes in a control array.
+        Public Delegate Sub [ArrayEventHandler](ByRef index As Short, ByRef value As Short)
+
+
+        Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+        End Sub
+
+        'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.
+        Public Sub EventHandler(ByRef value As Short)
+            ' Boxed so handlers can change the value, then copied back after DispatchEvent
+            ' returns.
+            Dim parameters As [Object]() = New [Object]() {value}
+            Interceptor.DispatchEvent(parameters)
+            value = CShort(parameters(0))
+        End Sub
+
+        'Raise event as an extender.
+        Public Shared Sub Raise(sender As IVB6Component, eventName As String, ByRef value As Short)
+            Dim parameters As [Object]() = New [Object]() {value}
+            VB6Utils.DispatchEvent(sender, eventName, parameters)
+            ' CShort throws on a value outside -32768 to 32767.
+            value = CShort(parameters(0))
+        End Sub
+    End Class
+End Namespace
