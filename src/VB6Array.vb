@@ -354,7 +354,7 @@ Partial Public Class VB6Array(Of T)
 	''' <summary>
 	''' Creates a copy of the array.
 	''' </summary>
-	Private Function ICloneable_Clone() As Object Implements ICloneable.Clone
+	Private Function PrivateClone() As Object Implements ICloneable.Clone
 		' - Object.MemberwiseClone only copies the array properties, not its items
 		' - Array.Clone doesn't return a proper VB6Array(Of T), but just a typed T() array
 		' So we first call MemberwiseClone and then copy the array items as well.

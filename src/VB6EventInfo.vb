@@ -2,7 +2,7 @@
 ''' Name is the default member, so a bare reference yields the event name. The parameter
 ''' collection starts empty and can only be filled from inside this library.
 ''' </summary>
-<VB6Object("VBRUN.EventInfo", DefaultMember:=NameOf(Name))>
+<VB6Object("VBRUN.EventInfo", DefaultMember:=NameOf(VB6EventInfo.Name))>
 Public Class VB6EventInfo
 
     Private m_Name As String

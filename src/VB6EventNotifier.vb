@@ -39,11 +39,28 @@ Public Class VB6EventNotifier
 
     ' notify AFTER the control event has been raised
     Friend Shared Sub NotifyAfterEvent(ByVal source As Object, eventName As String, eventArgs() As Object)
+        Notify(AfterControlEventEvent, source, eventName, eventArgs)
     End Sub
 
     ' notify BEFORE the control event is raised
     Friend Shared Function NotifyBeforeEvent(ByVal source As Object, eventName As String, eventArgs() As Object) As Boolean
-        Return False
+        Return Notify(BeforeControlEventEvent, source, eventName, eventArgs)
+    End Function
+
+    ''' <summary>
+    ''' Raises one of the two events while notification is enabled and it has listeners, and
+    ''' returns the Cancel its handlers left.
+    ''' </summary>
+    Private Shared Function Notify(handler As NotifyEventHandler, ByVal source As Object, eventName As String, eventArgs() As Object) As Boolean
+        If Not NotificationIsEnabled OrElse Not EventHasListeners(handler) Then Return False
+        Dim e As New VB6NotifyEventArgs(source, eventName, eventArgs)
+        NotificationIsActive = True
+        Try
+            handler.Invoke(e)
+        Finally
+            NotificationIsActive = False
+        End Try
+        Return e.Cancel
     End Function
 
     Public Shared Event AfterControlEvent As NotifyEventHandler

@@ -2,7 +2,7 @@
 ''' Value is the default member, so plain reads and assignments in ported code reach the
 ''' parameter value. Name is fixed when the parameter is created.
 ''' </summary>
-<VB6Object("VBRUN.EventParameter", DefaultMember:=NameOf(Value))>
+<VB6Object("VBRUN.EventParameter", DefaultMember:=NameOf(VB6EventParameter.Value))>
 Public Class VB6EventParameter
 
     Private m_Name As String

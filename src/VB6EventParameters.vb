@@ -1,4 +1,4 @@
-<VB6Object("VBRUN.EventParameters", DefaultMember:=NameOf(Item))>
+<VB6Object("VBRUN.EventParameters", DefaultMember:=NameOf(VB6EventParameters.Item))>
 Public Class VB6EventParameters
     Implements IEnumerable
 

@@ -1,10 +1,10 @@
-Imports Scripting
+Imports DorteTia.VB6Library.Scripting
 
 ''' <summary>
 ''' Wraps a FileInfo. After Delete the wrapper is empty, and every member, including ToString,
 ''' raises error 53.
 ''' </summary>
-<VB6Object("Scripting.File", DefaultMember:=NameOf(Path))>
+<VB6Object("Scripting.File", DefaultMember:=NameOf(VB6File.Path))>
 Public Class VB6File
 
     Private m_FileInfo As IO.FileInfo = Nothing

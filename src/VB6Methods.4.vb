@@ -748,7 +748,7 @@ Partial Public Module VB6Methods
             Else
                 Dim s1 As String = ByteArrayToString6(bytes)
                 convType = convType And Not (VBA.VbStrConv.vbFromUnicode)
-                Return StrConv6(s1, CType(convType, VB.VbStrConv))
+                Return StrConv6(s1, convType)
             End If
         Else
             ' convert the current Unicode -> DBCS and then to Byte()
@@ -789,7 +789,7 @@ Partial Public Module VB6Methods
                 If i + 1 < value.Length Then
                     code += CType(AscW(value(i + 1)), UInt16) << 8
                 End If
-                sb.Append(Chr(code))
+                sb.Append(ChrW(code))
                 i += 1
             Next
             value = sb.ToString()
@@ -823,7 +823,7 @@ Partial Public Module VB6Methods
             For i As Integer = 0 To value.Length - 1
                 Dim code As UInt16 = value(i)
                 If i + 1 < value.Length Then
-                    code += CType(value(i + 1) << 8, UInt16)
+                    code += CType(value(i + 1), UInt16) << 8
                 End If
                 Dim ch As Char = VB.ChrW(code)
                 l.AddRange(System.Text.Encoding.Default.GetBytes(CStr(ch)))

@@ -364,7 +364,7 @@ Public Module VB6SpecialMethods
             End If
         ElseIf obj.[GetType]().IsEnum Then
             ' An enum's default value is its numeric value.
-            Return VB6Helpers.CInt(obj)
+            Return CInt6(obj)
         End If
 
         Dim value As Object

@@ -195,7 +195,7 @@ Public Module VB6Support
         If array Is Nothing Then
             Return Nothing
         Else
-            Return CType(array.Clone(deepCloning), VB6Array(Of T))
+            Return CType(CType(array, IVB6Array).Clone(deepCloning), VB6Array(Of T))
         End If
     End Function
 
@@ -884,7 +884,7 @@ Public Module VB6Support
     ''' <param name="value">The color to convert.</param>
     ''' <returns>A Color object for the specified value.</returns>
     Public Function FromOleColor6(value As Integer) As Color
-        Return FromOleColor(value)
+        Return VB6Utils.FromOleColor(value)
     End Function
 
     ''' <summary>
@@ -893,7 +893,7 @@ Public Module VB6Support
     ''' <param name="value">The color to convert.</param>
     ''' <returns>A Color object for the specified value.</returns>
     Public Function FromOleColor6(value As Long) As Color
-        Return FromOleColor6(LongToInt(value))
+        Return FromOleColor6(VB6Utils.LongToInt(value))
     End Function
 
     ''' <summary>

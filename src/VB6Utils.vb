@@ -117,6 +117,13 @@ Public Class VB6Utils
                 End If
             End If
 
+            ' A dispatcher serves the handler delegate named after it: VB6IntegerEventDispatcher
+            ' serves VB6IntegerEventHandler.
+            If ty.IsSubclassOf(GetType(VB6EventDispatcherBase)) AndAlso Not ty.IsAbstract Then
+                Dim handlerType As Type = ty.Assembly.GetType(ty.FullName.Replace("EventDispatcher", "EventHandler"))
+                If handlerType IsNot Nothing Then EventDispatchers(handlerType) = CType(Activator.CreateInstance(ty), VB6EventDispatcherBase)
+            End If
+
             For Each nestedType In ty.GetNestedTypes
                 ProcessType(nestedType)
             Next

@@ -1,6 +1,6 @@
 Public Class VB6Var
 
-    Public Shared Function CallByName(obj, ProcName As String, CallType As CallType, Args() As Object) As VB6Variant
+    Public Shared Function CallByName(obj As Object, ProcName As String, CallType As CallType, Args() As Object) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6VariantMethods.CallByName6(obj, ProcName, CallType, Args))
     End Function
 
@@ -22,7 +22,7 @@ Public Class VB6Var
         ' through DateAdd6 instead.
         Return VB6VariantMethods.CVar6(Microsoft.VisualBasic.DateAndTime.DateAdd(Interval, Number, DateValue))
     End Function
-    Public Shared Function DateAdd(Interval As String, Number As Double, DateValue) As VB6Variant
+    Public Shared Function DateAdd(Interval As String, Number As Double, DateValue As Object) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6VariantMethods.DateAdd6(Interval, Number, DateValue))
     End Function
 
@@ -31,14 +31,14 @@ Public Class VB6Var
         ' and WeekOfYear results.
         Return VB6VariantMethods.CVar6(VB6VariantMethods.DateDiff6(Interval, Date1, Date2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
     End Function
-    Public Shared Function DateDiff(Interval As String, Date1, Date2) As VB6Variant
+    Public Shared Function DateDiff(Interval As String, Date1 As Object, Date2 As Object) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6VariantMethods.DateDiff6(Interval, Date1, Date2, vbSunday, FirstWeekOfYear.Jan1))
     End Function
 
     Public Shared Function DatePart(Interval As DateInterval, DateValue As Date) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6VariantMethods.DatePart6(Interval, DateValue, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))
     End Function
-    Public Shared Function DatePart(Interval As String, DateValue) As VB6Variant
+    Public Shared Function DatePart(Interval As String, DateValue As Object) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6VariantMethods.DatePart6(Interval, DateValue, vbSunday, FirstWeekOfYear.Jan1))
     End Function
 
@@ -58,7 +58,7 @@ Public Class VB6Var
     ''' Both values are evaluated before the call, because they are ordinary arguments. A side
     ''' effect in the unchosen branch still runs.
     ''' </summary>
-    Public Shared Function IIf(expression As Boolean, trueValue, falseValue) As VB6Variant
+    Public Shared Function IIf(expression As Boolean, trueValue As Object, falseValue As Object) As VB6Variant
         Return VB6VariantMethods.CVar6(VB6Methods.IIf6(expression, trueValue, falseValue))
     End Function
 

@@ -287,7 +287,7 @@ Partial Public Structure VB6Variant
                     s1 = CSng(Value) : Return CType(s1.CompareTo(num), VB6Variant)
                 End If
             Case VariantType.[Double]
-                d1 = CDbl(Value) : Return CType(d1.CompareTo(DirectCast(num, Double)), VB6Variant)
+                d1 = CDbl(Value) : Return CType(d1.CompareTo(num), VB6Variant)
             Case VariantType.Currency, VariantType.[Decimal]
                 If (CanConvertToDecimal(num)) Then
                     d = CDec(Value) : Return CType(d.CompareTo(CDec(num)), VB6Variant)
@@ -295,7 +295,7 @@ Partial Public Structure VB6Variant
                     d = CDec(Value) : Return CType(d.CompareTo(num), VB6Variant)
                 End If
             Case VariantType.[Date]
-                d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(DirectCast(num, Double)), VB6Variant)
+                d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(num), VB6Variant)
             Case VariantType.[String]
                 If (Value Is Nothing OrElse Value.ToString.Length = 0) Then
                     Return CType(1, VB6Variant)
@@ -305,9 +305,9 @@ Partial Public Structure VB6Variant
                 d1 = VB6Methods.CDbl6(Value)
                 Return CType(d1.CompareTo(num), VB6Variant)
             Case VariantType.Object
-                d1 = VB6Methods.CDbl6(GetNumericValue()) : Return CType(d1.CompareTo(DirectCast(num, Double)), VB6Variant)
+                d1 = VB6Methods.CDbl6(GetNumericValue()) : Return CType(d1.CompareTo(num), VB6Variant)
             Case Else
-                d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(DirectCast(num, Double)), VB6Variant)
+                d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(num), VB6Variant)
         End Select
     End Function
 

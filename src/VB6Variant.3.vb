@@ -282,8 +282,8 @@ Partial Public Structure VB6Variant
     End Function
 
     Private Shared Function IsInteger(text As String) As Boolean
-        Dim result As [Integer] = 0
-        Return [Integer].TryParse(text, result)
+        Dim result As Integer = 0
+        Return Integer.TryParse(text, result)
     End Function
 
     Private Shared Function IsInteger(obj As Object) As Boolean

@@ -3,10 +3,6 @@ Imports System.Runtime.InteropServices
 
 Partial Public Structure VB6Variant
 
-    Public ReadOnly Value As Object
-    Public Shared ReadOnly [Empty] As VB6Variant
-    Public Shared ReadOnly [Null] As VB6Variant
-
 #Region "Multiplication Operators"
 
     Public Shared Operator *(ByVal var As VB6Variant, ByVal var2 As VB6Variant) As VB6Variant

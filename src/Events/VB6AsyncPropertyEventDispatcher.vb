@@ -7,6 +7,14 @@ Namespace Events
 
 
         Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+            Dim prop As VB6AsyncProperty = DirectCast(args(0), VB6AsyncProperty)
+            If index >= 0 Then
+                DirectCast(handler, ArrayEventHandler).Invoke(index, prop)
+            Else
+                DirectCast(handler, VB6AsyncPropertyEventHandler).Invoke(prop)
+            End If
+            ' The handler may replace the ByRef property, so it is copied back for the caller.
+            args(0) = prop
         End Sub
 
         'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.

@@ -7,6 +7,14 @@ Namespace Events
 
 
         Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+            Dim value As [String] = CStr(args(0))
+            If index >= 0 Then
+                DirectCast(handler, ArrayEventHandler).Invoke(index, value)
+            Else
+                DirectCast(handler, VB6ByrefStringEventHandler).Invoke(value)
+            End If
+            ' The handler may change the ByRef value, so it is copied back for the caller.
+            args(0) = value
         End Sub
 
         'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.

@@ -8,6 +8,17 @@ Namespace Events
 
 
         Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+            Dim keyCode As Short = CShort(args(0))
+            Dim shift As Short = CShort(args(1))
+            Dim callbackField As String = CStr(args(2))
+            Dim callbackDate As Date = VB6Methods.CDate6(args(3))
+            If index >= 0 Then
+                DirectCast(handler, ArrayEventHandler).Invoke(index, keyCode, shift, callbackField, callbackDate)
+            Else
+                DirectCast(handler, VB6CallbackKeyDownEventHandler).Invoke(keyCode, shift, callbackField, callbackDate)
+            End If
+            ' Only callbackDate is ByRef, so only it is copied back.
+            args(3) = callbackDate
         End Sub
 
         'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.

@@ -7,6 +7,16 @@ Namespace Events
 
 
         Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+            Dim CX As Integer = CInt(args(0))
+            Dim CY As Integer = CInt(args(1))
+            If index >= 0 Then
+                DirectCast(handler, ArrayEventHandler).Invoke(index, CX, CY)
+            Else
+                DirectCast(handler, VB6ClientToHostWindowEventHandler).Invoke(CX, CY)
+            End If
+            ' Both values are ByRef, so both are copied back.
+            args(0) = CX
+            args(1) = CY
         End Sub
 
 

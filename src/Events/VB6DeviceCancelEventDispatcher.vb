@@ -8,6 +8,18 @@ Namespace Events
 
 
         Public Overrides Sub Dispatch(handler As [Delegate], index As Short, ParamArray args() As [Object])
+            Dim deviceType As Integer = CInt(args(0))
+            Dim deviceID As Integer = CInt(args(1))
+            Dim deviceName As String = CStr(args(2))
+            Dim deviceData As Integer = CInt(args(3))
+            Dim cancel As Boolean = CBool(args(4))
+            If index >= 0 Then
+                DirectCast(handler, ArrayEventHandler).Invoke(index, deviceType, deviceID, deviceName, deviceData, cancel)
+            Else
+                DirectCast(handler, VB6DeviceCancelEventHandler).Invoke(deviceType, deviceID, deviceName, deviceData, cancel)
+            End If
+            ' Only cancel is ByRef, so only it is copied back.
+            args(4) = cancel
         End Sub
 
         'Raise event as a sink. Intercepts a call on the sink and calls the appropriate callback.

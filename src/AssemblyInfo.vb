@@ -1,0 +1,1 @@
+<Assembly: VB6SupportLibrary("DorteTia.VB6Library")>
