@@ -224,10 +224,26 @@ Public Class VB6App
         End If
     End Sub
 
+    ''' <summary>
+    ''' VB6's event types 1 (error) and 2 (warning) keep their meaning; any other is information.
+    ''' </summary>
     Private Sub LogToEventLog(logBuffer As String, Optional eventType As Integer = 4)
+        Dim entryType As EventLogEntryType = EventLogEntryType.Information
+        If eventType = 1 Then entryType = EventLogEntryType.Error
+        If eventType = 2 Then entryType = EventLogEntryType.Warning
+        EventLog.WriteEntry(EXEName, logBuffer, entryType)
     End Sub
 
+    ''' <summary>
+    ''' Appends one line to the log file; with overwrite, the first entry of the run starts the file
+    ''' afresh. Without a path set by StartLogging, the entry goes to vbevents.log.
+    ''' </summary>
     Private Sub LogToFile(logBuffer As String, Optional eventType As Integer = 4, Optional overwrite As Boolean = False)
+        Dim append As Boolean = Not (overwrite AndAlso m_FirstLog)
+        m_FirstLog = False
+        Using writer As New StreamWriter(If(String.IsNullOrEmpty(LogPath), VB6LOGNAME, LogPath), append)
+            writer.WriteLine(logBuffer)
+        End Using
     End Sub
 
     ''' <summary>

@@ -14,7 +14,7 @@ Partial Public Module VB6Methods
     Public ReadOnly Property App6() As VB6App
         Get
             If m_App6 Is Nothing Then
-                m_App6 = New VB6App()
+                m_App6 = New VB6App(VB6SpecialMethods.ClientAssembly, VB6SpecialMethods.ClientInfo)
             End If
             Return m_App6
         End Get
