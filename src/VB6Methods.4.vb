@@ -207,7 +207,8 @@ Partial Public Module VB6Methods
             ' for the caller too.
             values(i) = GetDefaultMember6(values(i))
         Next
-        Return Functions.Choose(Of Object)(index, values)
+        ' VB6's index is 1-based; Functions.Choose is 0-based.
+        Return Functions.Choose(Of Object)(index - 1, values)
     End Function
 
     Public Function CInt6(value As Object) As Integer
@@ -259,7 +260,8 @@ Partial Public Module VB6Methods
             ' formatted.
             Return ByteArrayToString6(value)
         Else
-            Return Str6(value)
+            ' Str keeps a leading space for the sign of a positive number; CStr doesn't.
+            Return Str6(value).TrimStart(" "c)
         End If
     End Function
 
@@ -739,15 +741,15 @@ Partial Public Module VB6Methods
         If bytes IsNot Nothing Then
             bytes = StrConv6(bytes, convType, localeID)
             ' Odd-length byte results converted with vbFromUnicode stay Byte(). Otherwise the
-            ' bytes become a string and the remaining flags, without vbFromUnicode, are
-            ' applied to it.
+            ' bytes become a string and the remaining flags, without vbUnicode and
+            ' vbFromUnicode (the byte conversion did those), are applied to it.
             If bytes.Length Mod 2 <> 0 And (convType And VBA.VbStrConv.vbFromUnicode) <> 0 Then
                 ' return a Byte() when resulting array has odd length and we need to convert
                 ' the current DBCS -> Unicode (VBA doesn't exactly handle this case!)
                 Return bytes
             Else
                 Dim s1 As String = ByteArrayToString6(bytes)
-                convType = convType And Not (VBA.VbStrConv.vbFromUnicode)
+                convType = convType And Not (VBA.VbStrConv.vbUnicode Or VBA.VbStrConv.vbFromUnicode)
                 Return StrConv6(s1, convType)
             End If
         Else

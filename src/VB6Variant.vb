@@ -234,6 +234,8 @@ Partial Public Structure VB6Variant
             Select Case VarType And CType(63, VariantType)
                 Case VariantType.Empty
                     result = "Empty"
+                Case VariantType.Null
+                    result = "Null"
                 Case VariantType.Short
                     result = "Integer"
                 Case VariantType.Long

@@ -954,7 +954,7 @@ Public Module VB6VariantMethods
       Dim x As Object = VB6SpecialMethods.GetDefaultMember6(obj, New Object() {})
       ' Recursion happens only when the default member yields a different value. A default
       ' member that returns the object itself ends the check with False.
-      If x <> obj Then Return IsNull6(x)
+      If x IsNot obj Then Return IsNull6(x)
     End If
     Return False
   End Function
@@ -986,7 +986,7 @@ Public Module VB6VariantMethods
          Not TypeOf value Is DBNull AndAlso
          Not IsEmpty6(value) Then
         Dim type As Type = value.GetType
-        If type.Equals(GetType(String)) AndAlso
+        If Not type.Equals(GetType(String)) AndAlso
            Not type.IsValueType AndAlso
            Not type.IsArray Then
           Return True

@@ -1,0 +1,74 @@
+Imports Xunit
+
+Public Class VariantTests
+    <Fact>
+    Public Sub VariantValuesReportTheirType()
+        Assert.Equal("Double", TypeName6(CVar6(1.5)))
+        Assert.Equal(VariantType.String, VarType6(CVar6("a")))
+        Assert.True(IsEmpty6(VB6Variant.Empty))
+        Assert.True(IsNull6(VB6Variant.Null))
+        Assert.Equal("Null", TypeName6(VB6Variant.Null))
+        Assert.True(IsNumeric6(CVar6("12")))
+        Assert.True(IsDate6("2024-05-03"))
+        Assert.True(IsError6(CVErr6(5)))
+        Assert.True(IsArray6(CVar6(New Integer() {1})))
+        Assert.True(IsObject6(New Collection))
+        Assert.False(IsObject6("s"))
+        Assert.False(IsNull6(New Widget()))
+    End Sub
+
+    <Fact>
+    Public Sub OperatorsFollowVB6Rules()
+        Assert.Equal(5, CInt(CVar6(2) + CVar6("3")))
+        Assert.Equal(8, CInt(CVar6(12) And CVar6(10)))
+        Assert.Equal("a", CStr(CVar6("a") & VB6Variant.Null))
+        Assert.Equal(3, CInt(CVar6(7) \ CVar6(2)))
+        Assert.Equal(1, CInt(CVar6(7) Mod CVar6(2)))
+        Assert.Equal(8.0, CDbl(CVar6(2) ^ CVar6(3)))
+        Assert.Equal(-4, CInt(-CVar6(4)))
+        Assert.True(CBool(CVar6(2) < CVar6(3)))
+        Assert.Equal(-1, CInt(Not CVar6(0)))
+    End Sub
+
+    <Fact>
+    Public Sub NullPropagatesAndEmptyIsZero()
+        Assert.True(IsNull6(VB6Variant.Null + 1))
+        Assert.True(IsNull6(CVar6(1) = VB6Variant.Null))
+        Assert.Equal(3, CInt(VB6Variant.Empty + 3))
+        Assert.True(CBool(VB6Variant.Empty = 0))
+    End Sub
+
+    <Fact>
+    Public Sub VariantArithmeticRaisesVB6Errors()
+        Assert.Equal(11, RaisedError(Function() CVar6(1) / CVar6(0)))
+        Assert.Equal(13, RaisedError(Function() CVar6("x") * 2))
+        Assert.Equal(6, RaisedError(Function() CShort6(40000)))
+        Assert.Equal(94, RaisedError(Function() CStr6(VB6Variant.Null)))
+    End Sub
+
+    <Fact>
+    Public Sub VB6VarFunctionsReturnVariants()
+        Assert.Equal("b", CStr(VB6Var.Choose(2, "a", "b")))
+        Assert.Equal("FF", CStr(VB6Var.Hex(255)))
+        Assert.Equal(-2, CInt(VB6Var.Int(-1.5)))
+        Assert.Equal("x", CStr(VB6Var.IIf(True, "x", "y")))
+        Assert.Equal(30, CInt(VB6Var.DateDiff("d", #1/1/2000#, #1/31/2000#)))
+        Assert.Equal("widget", CStr(VB6Var.CallByName(New Widget(), "Name", CallType.Get, New Object() {})))
+    End Sub
+
+    <Fact>
+    Public Sub ConversionFunctionsGiveVB6Results()
+        Assert.Equal("5", CStr6(5))
+        Assert.Equal(12.0, Val6("12abc"))
+        Assert.Equal("FF", Hex6(255))
+        Assert.Equal("17", Oct6(15))
+        Assert.Equal(-1, Fix6(-1.5))
+        Assert.Equal("b", Choose6(2, "a", "b"))
+        Assert.Equal(2, CInt6("2.5"))
+        Assert.Equal(2.5D, CDec6("2.5"))
+        Assert.True(CBool6("True"))
+        Assert.Equal(#5/3/2024#, CDate6("2024-05-03"))
+        Assert.Equal("ab", Concat6("a", "b"))
+        Assert.Equal("", FixNullString0(CObj(Nothing)))
+    End Sub
+End Class
