@@ -232,18 +232,14 @@ Public Class VB6Collection(Of T)
         If index >= FirstInvalidIndex Then
             ' Update the hashtable and locate the index for the indicated key.
             For i = FirstInvalidIndex To Keys.Count
-                ' Rewrites the cached position of each key met from FirstInvalidIndex onward
-                ' and stops at the requested key. Keyless slots are skipped.
+                ' Rewrites the cached position of each key from FirstInvalidIndex to the end, so
+                ' no stale position is left behind. Keyless slots are skipped.
                 Dim Key1 As String = Keys(i - 1)
                 If Key1 Is Nothing Then Continue For
                 Indices(Key1) = i
-                If String.Equals(key, Key1, StringComparison.InvariantCultureIgnoreCase) Then
-                    index = i
-                    FirstInvalidIndex = index + 1
-                    If FirstInvalidIndex > Keys.Count Then FirstInvalidIndex = Integer.MaxValue
-                    Exit For
-                End If
+                If String.Equals(key, Key1, StringComparison.InvariantCultureIgnoreCase) Then index = i
             Next
+            FirstInvalidIndex = Integer.MaxValue
         End If
 
         Return index

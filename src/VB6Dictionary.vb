@@ -118,9 +118,11 @@ Public Class VB6Dictionary
             If Exists(oldKey) = False Then Err.Raise(32811)
             Dim item = Me.Item(oldKey)
             ' The value was read through Item, which does not insert here because the key
-            ' exists, and is moved to the new key without being copied again.
-            Dictionary.Remove(oldKey)
+            ' exists, and is moved to the new key without being copied again. A new key that is
+            ' already taken raises 457 and keeps the entry.
             value = GetKeyValue(value)
+            If Exists(value) Then Err.Raise(457)
+            Dictionary.Remove(oldKey)
             Dictionary.Add(value, item)
         End Set
     End Property
