@@ -403,7 +403,8 @@ Friend Module Functions
    End Function
 
    Public Function IsUdtTypeRequiringGetPut(type As Type) As Boolean
-      Return False
+      ' Records are read and written field by field through their own IVB6FileGetPut.
+      Return GetType(IVB6FileGetPut).IsAssignableFrom(type)
    End Function
 
    Public Function IsUdtTypeRequiringInitialization(type As Type) As Boolean

@@ -54,7 +54,7 @@ Public Module VB6FileMethods
             If recordNumber >= 0 Then
                 destByte = recordLen * (recordNumber - 1)
             ElseIf (curByte Mod recordLen) <> 0 Then
-                destByte = CLng((curByte / recordLen + 1) * recordLen)
+                destByte = (curByte \ recordLen + 1) * recordLen
             End If
             If destByte <> curByte Then FileSystem.Seek(fileNumber, destByte + 1)
 
@@ -383,6 +383,7 @@ Public Module VB6FileMethods
             Dim theVVal As VB6Variant = DirectCast(If(value, tmpVar), VB6Variant)
             Dim theValue As Object = theVVal.Value
             FileSystem.FileGetObject(fileNumber, theValue, recordNumber)
+            value = New VB6Variant(theValue)
 
         ElseIf vt.IsArray Then
             Dim theArray As Array = value
@@ -1179,9 +1180,8 @@ Public Module VB6FileMethods
         Dim position As Long = FileSystem.Seek(fileNumber)
         If OpenFileInfos(fileNumber).Mode = OpenMode.Random Then
             Dim recordLen As Integer = GetRecordLength(fileNumber)
-            ' "/" is floating-point division, and CLng rounds the quotient to the nearest whole
-            ' number.
-            position = CLng((position - 1 + (recordLen - 1)) / recordLen + 1)
+            ' A position inside a record counts as the next record.
+            position = (position - 1 + (recordLen - 1)) \ recordLen + 1
             If OpenFileInfos(fileNumber).EOFSeek = Long.MaxValue Then position += 1
         End If
         Return position
