@@ -98,7 +98,9 @@ Friend Class FsoHelpers
 	End Function
 
 	Public Shared Function GetFileDescription(ByVal path As String) As String
-		Return ""
+		' Windows names a type it doesn't know by its extension: "TXT File", or "File" with none.
+		Dim extension As String = IO.Path.GetExtension(path).TrimStart("."c).ToUpper()
+		Return If(extension = "", "File", extension & " File")
 	End Function
 
 	''' <summary>

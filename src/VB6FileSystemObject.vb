@@ -79,12 +79,10 @@ Public Class VB6FileSystemObject
             Dim folders = My.Computer.FileSystem.GetDirectories(folderPath, FileIO.SearchOption.SearchTopLevelOnly, searchString)
             If folders.Count > 0 Then
                 For Each folder In folders
-                    ' The helper fills sourcePath from each matched folder's path, and that is
-                    ' appended to destination for each match.
-                    Dim root As String = Path.GetPathRoot(folder)
-                    Dim sourcePath As String = ""
-                    FsoHelpers.ExtractPathAndFileName(folder, root, sourcePath)
-                    My.Computer.FileSystem.CopyDirectory(folder, Path.Combine(destination, sourcePath), overWriteFiles)
+                    ' Each matched folder's name is appended to destination. The runtime gives the
+                    ' matched path with the system's own separator, so its name is taken as
+                    ' CopyFile takes a file's.
+                    My.Computer.FileSystem.CopyDirectory(folder, Path.Combine(destination, Path.GetFileName(folder)), overWriteFiles)
                 Next
             Else
                 ' An empty folder match raises the classic VB "Path not found" error (76).
@@ -375,10 +373,7 @@ Public Class VB6FileSystemObject
             Dim folders = My.Computer.FileSystem.GetDirectories(folderPath, FileIO.SearchOption.SearchTopLevelOnly, searchString)
             If folders.Count > 0 Then
                 For Each folder In folders
-                    Dim root As String = Path.GetPathRoot(folder)
-                    Dim sourcePath As String = ""
-                    FsoHelpers.ExtractPathAndFileName(folder, root, sourcePath)
-                    My.Computer.FileSystem.MoveDirectory(folder, Path.Combine(destination, sourcePath))
+                    My.Computer.FileSystem.MoveDirectory(folder, Path.Combine(destination, Path.GetFileName(folder)))
                 Next
             Else
                 ' No match raises "Path not found" (76).
