@@ -349,7 +349,11 @@ Public Class DebugHelpers
     End Get
   End Property
 
+  ''' <summary>
+  '''   Send the formatted message to System.Diagnostics.Trace when <see cref="TraceLevel" /> is above 0.
+  ''' </summary>
   Public Shared Sub Trace(message As String, ParamArray args() As String)
+    If TraceLevel > 0 Then System.Diagnostics.Trace.WriteLine(String.Format(message, args))
   End Sub
 
   Public Shared Function UseLoadFrom() As Boolean

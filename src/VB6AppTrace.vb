@@ -61,7 +61,7 @@ Public Class VB6AppTrace
         End Set
     End Property
 
-    Private Declare Sub OutputDebugString Lib "kernel32.dll" Alias "OutputDebugStringA" (ByRef lpOutputString As String)
+    Private Declare Sub OutputDebugString Lib "kernel32.dll" Alias "OutputDebugStringA" (ByVal lpOutputString As String)
 
     Public Sub New()
         Me.Enabled = True
@@ -95,6 +95,8 @@ Public Class VB6AppTrace
         'the first call to EnterMethod triggers logging
         If Me.StartTime < 0 Then
             Me.StartTime = VB6Methods.Timer6()
+            ' A pattern assigned to the ExcludePattern field applies as one handed to Init does.
+            If Not String.IsNullOrEmpty(Me.ExcludePattern) Then Me.ExcludeRegex = New Regex(Me.ExcludePattern, RegexOptions.IgnoreCase)
             SendToTrace("--- START -------------------------")
         End If
         If ((Me.Options And AppTraceOptions.AutoGC) <> 0) Then
