@@ -67,12 +67,14 @@ Public Class VB6Clipboard
     End Function
 
     Public Sub SetData(data As Object, Optional format As VBRUN.ClipBoardConstants = VBRUN.ClipBoardConstants.vbCFBitmap)
-        My.Computer.Clipboard.SetData(ClipboardConstant2DataFormat(format), data)
+        Dim dataObject As New DataObject(ClipboardConstant2DataFormat(format), data)
         ' A DIB is stored under Bitmap by the mapping and also under the Dib name, so readers
-        ' asking for either format find it.
+        ' asking for either format find it. Both go in one data object, since each call that
+        ' sets the clipboard replaces what it held.
         If format = VBRUN.ClipBoardConstants.vbCFDIB Then
-            My.Computer.Clipboard.SetData(DataFormats.Dib, data)
+            dataObject.SetData(DataFormats.Dib, data)
         End If
+        My.Computer.Clipboard.SetDataObject(dataObject)
     End Sub
 
     Public Sub SetText(str As String, Optional format As Integer = -1)
