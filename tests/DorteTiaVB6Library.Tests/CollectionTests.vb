@@ -65,5 +65,10 @@ Public Class CollectionTests
         d.CompareMode = Scripting.CompareMethod.TextCompare
         d.Add("A", 1)
         Assert.True(d.Exists("a"))
+        Dim sorted As New StringDictionary2(Of Integer) From {{"B", 2}, {"A", 1}}
+        Assert.Equal({"A", "B"}, sorted.Keys)
+        Assert.Equal(1, sorted("a"))
+        Dim keyed As New StringDictionary(Of Integer) From {{"A", 1}}
+        Assert.Equal({1, 9}, {keyed("a"), keyed.GetValue("b", 9)})
     End Sub
 End Class

@@ -70,5 +70,16 @@ Public Class VariantTests
         Assert.Equal(#5/3/2024#, CDate6("2024-05-03"))
         Assert.Equal("ab", Concat6("a", "b"))
         Assert.Equal("", FixNullString0(CObj(Nothing)))
+        Assert.Equal("", FixNullValue6(VB6Variant.Null))
+    End Sub
+
+    <Fact>
+    Public Sub OptionalAndByRefVariantParameters()
+        Dim omitted As Object = MissingNull6
+        FixOptionalParameter6(omitted)
+        Assert.True(IsNull6(omitted))
+        Dim text As Object = "a"
+        AssignVariantParameters6(text, CVar6("b"))
+        Assert.Equal("b", text)
     End Sub
 End Class
