@@ -10,16 +10,7 @@ Public Class VB6VBControlExtender
 
     Public Event ObjectEvent(info As VB6EventInfo)
 
-    Private ReadOnly m_Object As Object
-
-    Public ReadOnly Property [Object] As Object
-        Get
-            Return m_Object
-        End Get
-    End Property
-
     Public Sub New(obj As Object)
-        m_Object = obj
         ' Each event gets its own dispatcher, whose EventHandler hands the call to the
         ' interceptor that knows the event.
         For Each ev As EventInfo In obj.GetType().GetEvents()
