@@ -91,6 +91,7 @@ Partial Public Module VB6Methods
     Public Function CByte6(value As Object) As Byte
         ' Relies on implicit late-bound narrowing from Object, which needs Option Strict Off.
         ' Trimming first lets padded numeric strings convert.
+        If TypeOf value Is VB6Variant Then Return CDbl6(value)
         Return TrimString0(value)
     End Function
 
@@ -207,13 +208,15 @@ Partial Public Module VB6Methods
             ' for the caller too.
             values(i) = GetDefaultMember6(values(i))
         Next
-        ' VB6's index is 1-based; Functions.Choose is 0-based.
+        ' VB6's index is 1-based; Functions.Choose is 0-based. An index out of range gives Null.
+        If index < 1 OrElse index > values.Length Then Return Null6
         Return Functions.Choose(Of Object)(index - 1, values)
     End Function
 
     Public Function CInt6(value As Object) As Integer
         ' Late-bound Integer conversion rounds halves to even: "2.5" gives 2 and "3.5" gives
         ' 4.
+        If TypeOf value Is VB6Variant Then Return CDbl6(value)
         Return TrimString0(value)
     End Function
 
@@ -236,10 +239,12 @@ Partial Public Module VB6Methods
 
     Public Function CShort6(value As Object) As Short
         ' Same trimming and half-to-even rounding as CInt6, narrowed to Short.
+        If TypeOf value Is VB6Variant Then Return CDbl6(value)
         Return TrimString0(value)
     End Function
 
     Public Function CSng6(value As Object) As Single
+        If TypeOf value Is VB6Variant Then Return CDbl6(value)
         Return TrimString0(value)
     End Function
 
@@ -260,8 +265,8 @@ Partial Public Module VB6Methods
             ' formatted.
             Return ByteArrayToString6(value)
         Else
-            ' Str keeps a leading space for the sign of a positive number; CStr doesn't.
-            Return Str6(value).TrimStart(" "c)
+            ' An object gives its default member's text.
+            Return CStr(GetDefaultMember6(value))
         End If
     End Function
 

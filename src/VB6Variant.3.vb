@@ -318,8 +318,8 @@ Partial Public Structure VB6Variant
 #Region "Arithmetic Operator Overloads"
 
     Public Overloads Shared Operator +(var As VB6Variant, num As Boolean) As VB6Variant
-        ' CShort(True) is -1, so the negation adds 1 for True and 0 for False.
-        Return var + -CShort(num) 'Boolean is bitwise (0xFFFF)
+        ' CShort(True) is -1, so True adds -1 and False adds 0.
+        Return var + CShort(num) 'Boolean is bitwise (0xFFFF)
     End Operator
     Public Overloads Shared Operator +(num As Boolean, var As VB6Variant) As VB6Variant
         ' Addition is treated as commutative, so the reversed form just swaps the operands. The

@@ -499,6 +499,7 @@ Partial Public Structure VB6Variant
     ''' propagate. Anything else is rounded to Int32 and combined bitwise, e.g. 12 And 10 = 8.
     ''' </summary>
     Public Shared Operator And([var] As VB6Variant, var2 As VB6Variant) As VB6Variant
+        If [var].VarType = VariantType.Boolean AndAlso var2.VarType = VariantType.Boolean Then Return CBool([var].Value) And CBool(var2.Value)
         ' TRUE AND FALSE --> FALSE
         If [var].VarType = VariantType.Boolean AndAlso CBool([var].Value) = False Then
             CheckTrueFalseString(var2)

@@ -90,6 +90,7 @@ Partial Public Structure VB6Variant
     End Operator
 
     Public Shared Operator Or(var As VB6Variant, var2 As VB6Variant) As VB6Variant
+        If var.VarType = VariantType.Boolean AndAlso var2.VarType = VariantType.Boolean Then Return CBool(var.Value) Or CBool(var2.Value)
 
         ' A Boolean True on either side wins before the Null test, so True Or Null is True.
         ' The other operand still goes through CheckTrueFalseString before the shortcut
@@ -244,10 +245,10 @@ Partial Public Structure VB6Variant
         Select Case var.VarType
 
             Case VariantType.Single
-                Return var / CSng(-CShort(num))
+                Return var / CSng(CShort(num))
 
             Case VariantType.Double, VariantType.Currency, VariantType.Date, VariantType.Object, VariantType.Error, VariantType.Boolean, VariantType.Variant, VariantType.DataObject
-                Return var / CDbl(-CShort(num))
+                Return var / CDbl(CShort(num))
 
             Case VariantType.String
                 Return var / StrToDbl(num)
@@ -256,7 +257,7 @@ Partial Public Structure VB6Variant
                 Return var / CDec(num)
 
             Case Else
-                Return var / CDbl(-CShort(num))
+                Return var / CDbl(CShort(num))
 
         End Select
 
@@ -271,10 +272,10 @@ Partial Public Structure VB6Variant
         Select Case var.VarType
 
             Case VariantType.Single
-                Return CSng(-CShort(num)) / var
+                Return CSng(CShort(num)) / var
 
             Case VariantType.Double, VariantType.Currency, VariantType.Date, VariantType.Object, VariantType.Error, VariantType.Boolean, VariantType.Variant, VariantType.DataObject
-                Return CDbl(-CShort(num)) / var
+                Return CDbl(CShort(num)) / var
 
             Case VariantType.String
                 Return StrToDbl(num) / var
@@ -283,7 +284,7 @@ Partial Public Structure VB6Variant
                 Return CDec(num) / var
 
             Case Else
-                Return CDbl(-CShort(num)) / var
+                Return CDbl(CShort(num)) / var
 
         End Select
 

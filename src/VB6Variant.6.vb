@@ -427,6 +427,7 @@ Partial Public Structure VB6Variant
     ''' the other side is still returned, so Null propagates.
     ''' </summary>
     Public Overloads Shared Operator Xor(var As VB6Variant, var2 As VB6Variant) As VB6Variant
+        If var.VarType = VariantType.Boolean AndAlso var2.VarType = VariantType.Boolean Then Return CBool(var.Value) Xor CBool(var2.Value)
         Dim _Result As VB6Variant
         If var.VarType = Microsoft.VisualBasic.VariantType.Boolean AndAlso Not CBool(var.Value) Then
             ' False Xor var2 = var2

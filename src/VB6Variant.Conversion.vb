@@ -72,11 +72,11 @@ Partial Public Structure VB6Variant
     Public Shared Operator Not(ByVal var As VB6Variant) As VB6Variant
         Select Case var.VarType
             Case VariantType.Empty
-                Return 1
+                Return -1
             Case VariantType.Null
                 Return var
             Case VariantType.Integer
-                Return Not CShort(var.Value)
+                Return Not CInt(var.Value)
             Case VariantType.Single, VariantType.Double, VariantType.Currency, VariantType.Decimal
                 ' ToInt32 floors and range-checks before the bitwise complement is taken.
                 Return Not var.ToInt32()
@@ -206,7 +206,7 @@ Partial Public Structure VB6Variant
         If var2.VarType = VariantType.Null Then Return var2
         Select Case var.VarType
             Case VariantType.Currency
-                Return Nothing
+                Return var + -var2
             Case VariantType.Empty
                 ' Empty counts as zero, so Empty - x is -x.
                 Return -var2
@@ -223,8 +223,9 @@ Partial Public Structure VB6Variant
             Case VariantType.Decimal
                 Return CDec(var.Value) - var2
             Case VariantType.Date
-                ' Subtracting from a Date moves it back by the right operand's day count, and the
-                ' result stays a DateTime.
+                ' Subtracting a number from a Date moves it back by that day count, and the result
+                ' stays a DateTime; the difference of two Dates is a Double day count.
+                If var2.VarType = VariantType.Date Then Return VB6Support.DateToDouble6(var.Value) - var2.ToNumber()
                 Return CDate(var.Value).AddDays(-var2.ToNumber())
             Case VariantType.String
                 Return StrToDbl(var.Value) - var2
@@ -340,9 +341,8 @@ Partial Public Structure VB6Variant
             Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean
                 Return CDbl(Value)
             Case VariantType.Date
-                ' TimeSpan.Days keeps only whole days and truncates toward zero, so a date 2.75
-                ' days after the base gives 2, and one half a day before it gives 0.
-                Return CDate(Value).Subtract(New DateTime(599264352000000000L)).Days
+                ' The time of day is kept as the fraction of the day count.
+                Return VB6Support.DateToDouble6(Value)
             Case VariantType.String
                 ' This uses plain CDbl rather than StrToDbl, so the True/False check above does
                 ' not apply here.

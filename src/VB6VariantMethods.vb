@@ -1006,6 +1006,11 @@ Public Module VB6VariantMethods
   ''' well. But strings are not objects in VB6 why this method returns False
   ''' for strings or the MissingNull6 string.
   ''' </remarks>
+  Public Function IsObject6(ByVal [var] As VB6Variant) As Boolean
+    ' This overload is chosen at compile time when the argument's static type is VB6Variant.
+    Return IsObject6(CObj([var]))
+  End Function
+
   Public Function IsObject6(ByVal value As String) As Boolean
 
     ' STRING VALUES ARE NEVER OBJECTS IN VB6
@@ -1155,7 +1160,7 @@ Public Module VB6VariantMethods
   ''' </summary>
   Public Function Fix6(ByVal obj As Object) As Object
     ' Fix truncates toward zero: -2.5 gives -2, while Int6 gives -3. For 2.5 both give 2.
-    If CheckIsNull(obj) Then VB6Errors.InvalidUseOfNull(Nothing)
+    If CheckIsNull(obj) Then Return obj
     Return Fix(obj)
   End Function
 
@@ -1225,7 +1230,7 @@ Public Module VB6VariantMethods
   ''' </summary>
   Public Function Int6(ByVal obj As Object) As Object
     ' Int rounds down: -2.5 gives -3, while Fix6 gives -2.
-    If CheckIsNull(obj) Then VB6Errors.InvalidUseOfNull(Nothing)
+    If CheckIsNull(obj) Then Return obj
     Return Int(obj)
   End Function
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-<VB6Object("Tests.Widget")>
+<VB6Object("Tests.Widget", DefaultMember:="Name")>
 Public Class Widget
     Public Property Name As String = "widget"
 End Class

@@ -15,6 +15,8 @@ Public Class VariantTests
         Assert.True(IsObject6(New Collection))
         Assert.False(IsObject6("s"))
         Assert.False(IsNull6(New Widget()))
+        Dim held As VB6Variant = CVar6(New Collection)
+        Assert.True(IsObject6(held))
     End Sub
 
     <Fact>
@@ -28,6 +30,21 @@ Public Class VariantTests
         Assert.Equal(-4, CInt(-CVar6(4)))
         Assert.True(CBool(CVar6(2) < CVar6(3)))
         Assert.Equal(-1, CInt(Not CVar6(0)))
+        Assert.Equal(-100001, CInt(Not CVar6(100000)))
+        Assert.Equal(-1, CInt(Not VB6Variant.Empty))
+    End Sub
+
+    <Fact>
+    Public Sub BooleanCurrencyAndDateOperandsFollowVB6()
+        Assert.Equal(4, CInt(CVar6(5) + True))
+        Assert.Equal(-5, CInt(CVar6(5) / True))
+        Dim cost As VB6Variant = CVar6(5.5D) - CVar6(2)
+        Assert.Equal(3.5D, CDec(cost.Value))
+        Dim days As VB6Variant = CVar6(#1/10/2020#) - CVar6(#1/9/2020 12:00:00 PM#)
+        Assert.Equal(0.5, days.Value)
+        Assert.Equal(True, (CVar6(True) And CVar6(True)).Value)
+        Assert.Equal(False, (CVar6(False) Or CVar6(False)).Value)
+        Assert.Equal(False, (CVar6(True) Xor CVar6(True)).Value)
     End Sub
 
     <Fact>
@@ -44,6 +61,7 @@ Public Class VariantTests
         Assert.Equal(13, RaisedError(Function() CVar6("x") * 2))
         Assert.Equal(6, RaisedError(Function() CShort6(40000)))
         Assert.Equal(94, RaisedError(Function() CStr6(VB6Variant.Null)))
+        Assert.Equal(94, RaisedError(Function() CInt6(VB6Variant.Null)))
     End Sub
 
     <Fact>
@@ -51,6 +69,8 @@ Public Class VariantTests
         Assert.Equal("b", CStr(VB6Var.Choose(2, "a", "b")))
         Assert.Equal("FF", CStr(VB6Var.Hex(255)))
         Assert.Equal(-2, CInt(VB6Var.Int(-1.5)))
+        Assert.True(IsNull6(VB6Var.Int(VB6Variant.Null)))
+        Assert.True(IsNull6(VB6Var.Fix(VB6Variant.Null)))
         Assert.Equal("x", CStr(VB6Var.IIf(True, "x", "y")))
         Assert.Equal(30, CInt(VB6Var.DateDiff("d", #1/1/2000#, #1/31/2000#)))
         Assert.Equal("widget", CStr(VB6Var.CallByName(New Widget(), "Name", CallType.Get, New Object() {})))
@@ -59,6 +79,10 @@ Public Class VariantTests
     <Fact>
     Public Sub ConversionFunctionsGiveVB6Results()
         Assert.Equal("5", CStr6(5))
+        Assert.Equal("0.5", CStr6(0.5))
+        Assert.Equal("widget", CStr6(New Widget()))
+        Assert.Equal(0, CInt6(VB6Variant.Empty))
+        Assert.True(IsNull6(Choose6(3, "a", "b")))
         Assert.Equal(12.0, Val6("12abc"))
         Assert.Equal("FF", Hex6(255))
         Assert.Equal("17", Oct6(15))
