@@ -22,6 +22,19 @@ Public Class SupportMethods
         If Expression Is Nothing Then Return String.Empty
         If TypeOf Expression Is DBNull Then Return String.Empty
         If String.IsNullOrWhiteSpace(Style) Then Return Expression.ToString()
+        ' The named number formats become the .NET formats that give the same text. Yes/No,
+        ' True/False and On/Off use the zero section for 0 and the others for any other number.
+        Select Case Style
+            Case "general number" : Style = "G"
+            Case "currency" : Style = "C"
+            Case "fixed" : Style = "0.00"
+            Case "standard" : Style = "#,##0.00"
+            Case "percent" : Style = "0.00%"
+            Case "scientific" : Style = "0.00E+00"
+            Case "yes/no" : Style = """Yes"";""Yes"";""No"""
+            Case "true/false" : Style = """True"";""True"";""False"""
+            Case "on/off" : Style = """On"";""On"";""Off"""
+        End Select
         If TypeOf Expression Is DateTime Then
             Dim value As DateTime = CType(Expression, DateTime)
             Dim networkFormat As String = Style
@@ -46,6 +59,15 @@ Public Class SupportMethods
                 Return value.ToString("t")
             ElseIf String.Compare(networkFormat, "medium time", True) = 0 Then
                 Return value.ToString("h:mm tt")
+            ElseIf String.Compare(networkFormat, "general date", True) = 0 Then
+                ' A date without a time of day shows the date alone.
+                Return value.ToString(If(value.TimeOfDay.Ticks = 0, "d", "G"))
+            ElseIf String.Compare(networkFormat, "long date", True) = 0 Then
+                Return value.ToString("D")
+            ElseIf String.Compare(networkFormat, "medium date", True) = 0 Then
+                Return value.ToString("dd-MMM-yy")
+            ElseIf String.Compare(networkFormat, "long time", True) = 0 Then
+                Return value.ToString("T")
             Else
                 ' Contains is ordinal. A lowercase a and p anywhere in the style set am, and
                 ' an uppercase A and P set pm. This decides both 12-hour output and the final

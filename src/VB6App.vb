@@ -207,21 +207,23 @@ Public Class VB6App
 
     Private Shared m_FirstLog As Boolean = True
     ''' <summary>
-    ''' Mode 0 goes to the event log on Windows NT and to a file otherwise. When bit 2 is set,
-    ''' file logging takes precedence, and bit 16 requests overwriting.
+    ''' The two low bits choose the target: 0 the event log on Windows NT and a file otherwise,
+    ''' 1 nothing, 2 a file, 3 the event log. The flag bits above them are masked off, and bit 16
+    ''' requests overwriting the file.
     ''' </summary>
     Public Sub LogEvent(logBuffer As String, Optional eventType As Integer = 4)
-        If LogMode = 0 Then
-            If (Environment.OSVersion.Platform <> PlatformID.Win32NT) Then
-                LogToFile(logBuffer, eventType)
-            Else
+        Select Case LogMode And 3
+            Case 0
+                If (Environment.OSVersion.Platform <> PlatformID.Win32NT) Then
+                    LogToFile(logBuffer, eventType, (LogMode And 16) = 16)
+                Else
+                    LogToEventLog(logBuffer, eventType)
+                End If
+            Case 2
+                LogToFile(logBuffer, eventType, (LogMode And 16) = 16)
+            Case 3
                 LogToEventLog(logBuffer, eventType)
-            End If
-        ElseIf (LogMode And 2) = 2 Then
-            LogToFile(logBuffer, eventType, (LogMode And 16) = 16)
-        ElseIf (LogMode And 3) = 3 Then
-            LogToEventLog(logBuffer, eventType)
-        End If
+        End Select
     End Sub
 
     ''' <summary>

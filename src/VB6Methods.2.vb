@@ -19,8 +19,9 @@ Partial Public Module VB6Methods
                 ' writes 3 spaces to reach 16; at column 16 it writes a full 8.
                 If autoTab < 0 Then
                     text = New String(" "c, 8 - (DebugColumn Mod 8))
-                ElseIf autoTab > DebugColumn Then
-                    text = New String(" "c, autoTab - DebugColumn)
+                ElseIf autoTab - 1 > DebugColumn Then
+                    ' Tab(n) columns count from 1, while DebugColumn counts the characters written.
+                    text = New String(" "c, autoTab - 1 - DebugColumn)
                 End If
             End If
             ' print

@@ -528,9 +528,9 @@ Partial Public Module VB6Methods
             Return Len6(DirectCast(value, IVB6FixedString).Value)
         ElseIf TypeOf value Is StringBuilder6 Then
             Return DirectCast(value, StringBuilder6).Buffer.Length
-        ElseIf TypeOf value Is Decimal Then
-            ' A boxed Decimal is measured by its text, e.g. 12.5D gives 4, not by its storage
-            ' size.
+        ElseIf TypeOf value Is Decimal OrElse TypeOf value Is Date OrElse value.GetType().IsPrimitive Then
+            ' A boxed number, Boolean or Date is measured by its text, e.g. 12.5D gives 4, not by
+            ' its storage size.
             Return VB.Len(CStr(value))
         ElseIf TypeOf value Is VB6Variant Then
             Return Len6(DirectCast(value, VB6Variant))

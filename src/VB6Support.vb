@@ -309,13 +309,17 @@ Public Module VB6Support
     ''' Compares two values. 
     ''' </summary>
     Private Function Compare6(value1 As Object, value2 As Object) As Integer
-        ' Empty sorts before every other value and equals only Empty. This is checked before the
-        ' type tests, so Empty against an object or array raises no type mismatch.
+        ' Empty compares as "" against a string and as 0 against a number, and sorts before
+        ' every other value. This is checked before the type tests, so Empty against an object
+        ' or array raises no type mismatch.
         If IsEmpty6(value1) Then
             If IsEmpty6(value2) Then Return 0
+            Dim other As Object = GetVB6VariantValue(value2)
+            If TypeOf other Is String Then Return Compare6("", other)
+            If IsNumeric6(other) Then Return Compare6(0, other)
             Return -1
         End If
-        If IsEmpty6(value2) Then Return 1
+        If IsEmpty6(value2) Then Return -Compare6(value2, value1)
         If IsObject6(value1) OrElse IsObject6(value2) Then
             VB6Errors.TypeMismatch(Nothing)
         ElseIf IsArray6(value1) OrElse IsArray6(value2) Then
@@ -757,7 +761,7 @@ Public Module VB6Support
         Dim bytes() As Byte = EncodeAsTextBytes(text)
         If start > bytes.Length Then
             If Not returnByteArray Then Return ""
-            Return Byte.MinValue
+            Return New Byte() {}
         End If
         ' A length of Integer.MaxValue, as passed by the overload without length, means the rest
         ' of the data. With 10 bytes and start 3 this gives 8, i.e. offsets 2 to 9.

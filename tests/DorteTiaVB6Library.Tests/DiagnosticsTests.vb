@@ -32,6 +32,7 @@ Public Class DiagnosticsTests
                                         DebugPrintLine6()
                                     End Sub)
         Assert.Equal("a 5 " & vbCrLf, text)
+        Assert.Equal("ab       c" & vbCrLf, Traced(Sub() DebugPrintLine6("ab", TAB(10), "c")))
     End Sub
 
     <Fact>

@@ -50,6 +50,13 @@ Public Class StartupTests
         Call New VB6App().LogEvent("z")
         Assert.Equal("z", IO.File.ReadAllLines(defaultLog).Last())
         IO.File.Delete(defaultLog)
+
+        ' The flag bits are masked off the mode: 0 Or 16 logs to the file here, 3 to the event log.
+        App6.StartLogging(file, 0 Or 16)
+        App6.LogEvent("auto")
+        App6.StartLogging(file, 3)
+        App6.LogEvent("event log")
+        Assert.Equal("auto", IO.File.ReadAllLines(file).Last())
         IO.File.Delete(file)
     End Sub
 End Class

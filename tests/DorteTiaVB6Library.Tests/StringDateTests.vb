@@ -12,6 +12,7 @@ Public Class StringDateTests
         RSet6(text, "ab")
         Assert.Equal("  ab", text)
         Assert.Equal("Abc Def", StrConv6("abc def", VBA.VbStrConv.vbProperCase))
+        Assert.Equal(6, Len6(CVar6(123456)))
     End Sub
 
     <Fact>
@@ -32,6 +33,7 @@ Public Class StringDateTests
         Assert.Equal("bc", MidB6("abcd", 3, 4))
         Assert.Equal(5, InStrB6("abcd", "c"))
         Assert.Equal("AB", ByteArrayToString6(New Byte() {65, 0, 66, 0}))
+        Assert.Equal(New Byte() {}, EncodeMidB6("ab", 9, returnByteArray:=True))
     End Sub
 
     <Fact>
@@ -52,6 +54,10 @@ Public Class StringDateTests
         Assert.Equal("3.50", Format6(3.5, "0.00"))
         Assert.Equal("1,234.50", FormatNumber6(1234.5, 2))
         Assert.Equal("25.6%", FormatPercent6(0.256, 1))
+        Assert.Equal("25.60%", Format6(0.256, "Percent"))
+        Assert.Equal("Yes", Format6(True, "Yes/No"))
+        Assert.Equal("03-May-24", Format6(#5/3/2024#, "Medium Date"))
+        Assert.Equal(#5/3/2024#.ToString("d"), Format6(#5/3/2024#, "General Date"))
     End Sub
 
     <Fact>
@@ -62,5 +68,7 @@ Public Class StringDateTests
         Assert.True(LessThan6("a", "b"))
         Assert.True(GreaterThan6(3, "2"))
         Assert.Equal(False, Equal6(VB6Variant.Null, 1))
+        Assert.True(GreaterEqual6(VB6Variant.Empty, 0))
+        Assert.False(LessThan6(VB6Variant.Empty, -1))
     End Sub
 End Class
