@@ -333,7 +333,7 @@ Partial Public Class VB6Array(Of T)
 	''' </summary>
 	Public Overloads Function LBound(Optional ByVal rank As Integer = 1) As Integer Implements IVB6Array.LBound
 		' When the error call returns, Nothing gives 0 for an Integer result.
-		If rank < 0 OrElse rank > Me.Rank Then VB6Errors.SubscriptOutOfRange(Nothing) : Return Nothing
+		If rank < 1 OrElse rank > Me.Rank Then VB6Errors.SubscriptOutOfRange(Nothing) : Return Nothing
 		If rank = 1 Then
 			Return LBound1
 		ElseIf rank = 2 Then
@@ -437,7 +437,7 @@ Partial Public Class VB6Array(Of T)
 			Dim arr(Length1 - 1, Length2 - 1) As T
 			For i = 0 To Length1 - 1
 				For j = 0 To Length2 - 1
-					arr(i, j) = Me(i, j)
+					arr(i, j) = Me(i + LBound1, j + LBound2)
 				Next
 			Next
 			Return arr
@@ -446,7 +446,7 @@ Partial Public Class VB6Array(Of T)
 			For i = 0 To Length1 - 1
 				For j = 0 To Length2 - 1
 					For k = 0 To Length3 - 1
-						arr(i, j, k) = Me(i, j, k)
+						arr(i, j, k) = Me(i + LBound1, j + LBound2, k + LBound3)
 					Next
 				Next
 			Next
@@ -460,7 +460,7 @@ Partial Public Class VB6Array(Of T)
 	''' <param name="rank">The dimension present in the array, or the rank of the array</param>
 	''' <returns>The upper bound of the specified array rank</returns>
 	Public Overloads Function UBound(Optional ByVal rank As Integer = 1) As Integer Implements IVB6Array.UBound
-		If rank < 0 OrElse rank > Me.Rank Then VB6Errors.SubscriptOutOfRange(Nothing) : Return Nothing
+		If rank < 1 OrElse rank > Me.Rank Then VB6Errors.SubscriptOutOfRange(Nothing) : Return Nothing
 		If rank = 1 Then
 			Return UBound1
 		ElseIf rank = 2 Then

@@ -264,6 +264,8 @@ Public Module VB6ArrayMethods
 
 	Friend Sub InitializeSubArray(Of T)(ByRef array As T(), lbound As Integer, ubound As Integer)
 		' The type test runs once per call, and the result is passed to each element.
+		' Only records are built element by element; other elements keep their default.
+		If Not Functions.IsUdtType(GetType(T)) Then Return
 		Dim isUdt As Boolean = Functions.IsUdtTypeRequiringInitialization(GetType(T))
 
 		' The range is inclusive. Callers pass the first new index as lbound, so existing
@@ -277,6 +279,8 @@ Public Module VB6ArrayMethods
 	Friend Sub InitializeSubArray(Of T)(ByRef array As T(,),
 									  lbound As Integer, ubound As Integer,
 									  lbound2 As Integer, ubound2 As Integer)
+		' Only records are built element by element; other elements keep their default.
+		If Not Functions.IsUdtType(GetType(T)) Then Return
 		Dim isUdt As Boolean = Functions.IsUdtTypeRequiringInitialization(GetType(T))
 
 		For i As Integer = lbound To ubound
@@ -291,6 +295,8 @@ Public Module VB6ArrayMethods
 									  lbound As Integer, ubound As Integer,
 									  lbound2 As Integer, ubound2 As Integer,
 									  lbound3 As Integer, ubound3 As Integer)
+		' Only records are built element by element; other elements keep their default.
+		If Not Functions.IsUdtType(GetType(T)) Then Return
 		Dim isUdt As Boolean = Functions.IsUdtTypeRequiringInitialization(GetType(T))
 
 		For i As Integer = lbound To ubound
@@ -308,6 +314,8 @@ Public Module VB6ArrayMethods
 									  lbound2 As Integer, ubound2 As Integer,
 									  lbound3 As Integer, ubound3 As Integer,
 									  lbound4 As Integer, ubound4 As Integer)
+		' Only records are built element by element; other elements keep their default.
+		If Not Functions.IsUdtType(GetType(T)) Then Return
 		Dim isUdt As Boolean = Functions.IsUdtTypeRequiringInitialization(GetType(T))
 
 		For i As Integer = lbound To ubound

@@ -201,20 +201,23 @@ Public Class VB6Collection(Of T)
     ' Return the New index of the value identified by the argument.
     Private Function IndexFromArgument(ByVal arg As Object) As Integer
         ' Strings locate by key and Short or Integer by position. Anything else is converted
-        ' to Double and floored, so 2.7 gives 2. A value that will not convert goes to
-        ' InvalidProcedureCall.
+        ' to Double and floored, so 2.7 gives 2. A value that will not convert, or a position
+        ' outside 1 to Count, goes to InvalidProcedureCall before Add changes anything.
+        Dim index As Integer
         If TypeOf arg Is String Then
             Return IndexFromKey(arg.ToString())
         ElseIf TypeOf arg Is Short Or TypeOf arg Is Integer Then
-            Return CInt(arg)
+            index = CInt(arg)
         Else
             Try
-                Return CInt(Math.Floor(CDbl(arg)))
+                index = CInt(Math.Floor(CDbl(arg)))
             Catch ex As Exception
                 VB6Errors.InvalidProcedureCall(Nothing)
                 Return 0
             End Try
         End If
+        If index < 1 OrElse index > Values.Count Then VB6Errors.InvalidProcedureCall(Nothing)
+        Return index
     End Function
 
     Private Function IndexFromKey(ByVal key As String) As Integer

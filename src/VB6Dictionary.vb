@@ -9,11 +9,11 @@ Public Class VB6Dictionary
     ''' equals a non-numeric one, so "1" and 1 are different keys.
     ''' </summary>
     Private Class DictionaryComparer
-        Implements IEqualityComparer(Of Object)
+        Implements IEqualityComparer(Of Object), IEqualityComparer
 
         Public CaseInsensitive As Boolean
 
-        Public Overloads Function Equals(x As Object, y As Object) As Boolean Implements IEqualityComparer(Of Object).Equals
+        Public Overloads Function Equals(x As Object, y As Object) As Boolean Implements IEqualityComparer(Of Object).Equals, IEqualityComparer.Equals
 
             If KeyIsNumeric(x) Then
                 If Not KeyIsNumeric(y) Then Return False
@@ -35,7 +35,7 @@ Public Class VB6Dictionary
 
         End Function
 
-        Public Overloads Function GetHashCode(obj As Object) As Integer Implements IEqualityComparer(Of Object).GetHashCode
+        Public Overloads Function GetHashCode(obj As Object) As Integer Implements IEqualityComparer(Of Object).GetHashCode, IEqualityComparer.GetHashCode
             If KeyIsNumeric(obj) Then
                 ' Hashing the Double gives numerically equal keys of different types the same
                 ' hash, e.g. Integer 2 and Double 2.0.
@@ -56,7 +56,10 @@ Public Class VB6Dictionary
         End Function
     End Class
 
-    Private Dictionary As Dictionary(Of Object, Object)
+    ''' <summary>
+    ''' Keys, Items and For Each give the entries in the order they were added.
+    ''' </summary>
+    Private Dictionary As Specialized.OrderedDictionary
     Private Comparer As DictionaryComparer
     ''' <summary>
     ''' Dictionary(Of Object, Object) rejects a Nothing key, so Nothing is stored as this
@@ -88,16 +91,16 @@ Public Class VB6Dictionary
         End Get
     End Property
     ''' <summary>
-    ''' Gets or sets an item by key. Note that if the key you specify does not exist, a new empty string will be added in the collection.
+    ''' Gets or sets an item by key. Note that if the key you specify does not exist, it is added with an Empty item.
     ''' </summary>
     ''' <param name="key"></param>
     ''' <returns></returns>
     Default Public Property Item(key As Object) As Object
         Get
             key = GetKeyValue(key)
-            ' A read of a missing key inserts it with "", so reads can raise Count. Use Exists
+            ' A read of a missing key inserts it with Empty, so reads can raise Count. Use Exists
             ' to test without that side effect.
-            If Exists(key) = False Then Add(key, "")
+            If Exists(key) = False Then Add(key, Nothing)
             Return Dictionary.Item(key)
         End Get
         Set(value As Object)
@@ -129,14 +132,14 @@ Public Class VB6Dictionary
 
     Public Sub New()
         Comparer = New DictionaryComparer
-        Dictionary = New Dictionary(Of Object, Object)(Comparer)
+        Dictionary = New Specialized.OrderedDictionary(Comparer)
     End Sub
 
     Public Sub Add(key As Object, value As Object)
 
         key = GetKeyValue(key)
 
-        If Dictionary.ContainsKey(key) Then
+        If Dictionary.Contains(key) Then
             ' Error 457 is raised for a duplicate key, so the entry is never added.
             Err.Raise(457)
         End If
@@ -153,7 +156,7 @@ Public Class VB6Dictionary
     Public Function Exists(key As Object) As Boolean
 
         key = GetKeyValue(key)
-        Return Dictionary.ContainsKey(key)
+        Return Dictionary.Contains(key)
 
     End Function
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -198,7 +201,7 @@ Public Class VB6Dictionary
     End Operator
     Public Sub Remove(key As Object)
         key = GetKeyValue(key)
-        If Dictionary.ContainsKey(key) = False Then
+        If Dictionary.Contains(key) = False Then
             ' Error 32811 is raised for a missing key, so the entry is never removed.
             Err.Raise(32811, , "Method 'Remove' of object 'IDictionary' failed.")
         End If

@@ -333,7 +333,8 @@ Partial Public Module VB6Methods
         End If
     End Function
     Public Function IsArray6(value As VB6Variant) As Boolean
-        Return value.IsArray
+        ' A VB6Array held in a variant is an array too.
+        Return value.IsArray OrElse TypeOf value.Value Is IVB6Array
     End Function
     ''' <summary>
     ''' The typed array overloads return True without inspecting the argument, even when it is

@@ -631,27 +631,27 @@ Public Module VB6VariantMethods
       Dim arr As IVB6Array = DirectCast(value, IVB6Array)
       Select Case arr.Rank
         Case 1
-          ' The IVB6Array case mirrors the Array case, sizing with UBound and reading from index
-          ' 0 in each dimension.
-          Dim ret(arr.UBound(0)) As VB6Variant
+          ' The dimensions are 1-based. The result is zero-based, and its element i holds the
+          ' source's element at the lower bound plus i in each dimension.
+          Dim ret(arr.UBound(1) - arr.LBound(1)) As VB6Variant
           For i As Integer = 0 To ret.GetUpperBound(0)
-            ret(i) = CVar6(arr.GetValue(i))
+            ret(i) = CVar6(arr.GetValue(i + arr.LBound(1)))
           Next
           Return ret
         Case 2
-          Dim ret(arr.UBound(0), arr.UBound(1)) As VB6Variant
+          Dim ret(arr.UBound(1) - arr.LBound(1), arr.UBound(2) - arr.LBound(2)) As VB6Variant
           For i As Integer = 0 To ret.GetUpperBound(0)
             For j As Integer = 0 To ret.GetUpperBound(1)
-              ret(i, j) = CVar6(arr.GetValue(i, j))
+              ret(i, j) = CVar6(arr.GetValue(i + arr.LBound(1), j + arr.LBound(2)))
             Next
           Next
           Return ret
         Case 3
-          Dim ret(arr.UBound(0), arr.UBound(1), arr.UBound(2)) As VB6Variant
+          Dim ret(arr.UBound(1) - arr.LBound(1), arr.UBound(2) - arr.LBound(2), arr.UBound(3) - arr.LBound(3)) As VB6Variant
           For i As Integer = 0 To ret.GetUpperBound(0)
             For j As Integer = 0 To ret.GetUpperBound(1)
               For k As Integer = 0 To ret.GetUpperBound(2)
-                ret(i, j, k) = CVar6(arr.GetValue(i, j, k))
+                ret(i, j, k) = CVar6(arr.GetValue(i + arr.LBound(1), j + arr.LBound(2), k + arr.LBound(3)))
               Next
             Next
           Next

@@ -15,6 +15,14 @@ Public Class CollectionTests
         Dim widgets As New VB6ArrayNew(Of Widget)(1, 2)
         Assert.Equal("widget", widgets(2).Name)
         Assert.Equal(9, RaisedError(Function() a(0)))
+        Assert.Equal(9, RaisedError(Function() UBound6(a, 0)))
+        Assert.True(IsArray6(a))
+        Dim shifted As New VB6Array(Of String)(-1, 1, 1, 4)
+        shifted(-1, 1) = "first"
+        Assert.Equal("first", DirectCast(shifted.ToArray(), String(,))(0, 0))
+        Dim counted As New VB6Array(Of Integer)(2, 4)
+        counted(2) = 1 : counted(3) = 2 : counted(4) = 3
+        Assert.Equal({1, 2, 3}, DirectCast(CVarArray6(counted), VB6Variant()).Select(Function(v) CInt(v)))
     End Sub
 
     <Fact>
@@ -27,6 +35,10 @@ Public Class CollectionTests
         Assert.Equal(6, TransposeArray6(New Integer(,) {{1, 2, 3}, {4, 5, 6}})(2, 1))
         Assert.Equal({1, 2}, CloneArray6(New Integer() {1, 2}))
         Assert.Equal(13, RaisedError(Function() LBound6(5)))
+        Assert.Equal(New String() {Nothing, Nothing}, CreateArray6(Of String)(0, 1))
+        Dim items As Widget() = Nothing
+        Redim6(items, 0, 1)
+        Assert.Null(items(1))
     End Sub
 
     <Fact>
@@ -45,6 +57,10 @@ Public Class CollectionTests
         Assert.Equal(457, RaisedError(Sub() col.Add("q", "k1")))
         Assert.Equal(9, RaisedError(Function() col(9)))
         Assert.Equal(5, RaisedError(Function() col("nope")))
+        Assert.Equal(5, RaisedError(Sub() col.Add("v", "k9", 0)))
+        col.Add("v", "k9")
+        Assert.Equal(5, RaisedError(Sub() col.Add("u", "k8", 9)))
+        Assert.Equal(5, RaisedError(Function() col("k8")))
     End Sub
 
     <Fact>
@@ -61,6 +77,12 @@ Public Class CollectionTests
         Assert.Equal(1, d("B"))
         Assert.Equal(457, RaisedError(Sub() d.Key("B") = 2))
         Assert.True(d.Exists("B"))
+        d.Add("c", 3)
+        d.Remove(2)
+        d.Add("d", 4)
+        Assert.Equal({"B", "c", "d"}, d.Keys)
+        d("n") = d("n") + 1
+        Assert.Equal(1, d("n"))
         d.RemoveAll()
         d.CompareMode = Scripting.CompareMethod.TextCompare
         d.Add("A", 1)
