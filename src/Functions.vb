@@ -278,10 +278,12 @@ Friend Module Functions
          ' match here too.
          Select Case type.Name.ToLower
             ' Every numeric type gets a boxed Byte 0, not a zero of the requested type.
-            Case "integer", "long", "single", "double", "byte", "decimal", "short" : defValue = CByte(0)
+            Case "integer", "int16", "int32", "int64", "long", "single", "double", "byte", "decimal", "short" : defValue = CByte(0)
             Case "boolean" : defValue = False
             ' This is the zero point of OLE Automation dates, DateTime.FromOADate(0).
-            Case "date" : defValue = #12/30/1899#
+            Case "date", "datetime" : defValue = #12/30/1899#
+            ' A Variant reads back as Empty.
+            Case "vb6variant" : defValue = New VB6Variant()
             Case "string", "stringbuilder6" : defValue = ""
             Case Else
                ' The length comes from a template passed in defValue; without one this throws.

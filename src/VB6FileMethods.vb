@@ -289,7 +289,7 @@ Public Module VB6FileMethods
     End Sub
 
     ''' <summary>
-    ''' A position past the end of the file yields "" without reading. A length-prefixed string is
+    ''' A position at the end of the file yields "" without reading and sets EOF. A length-prefixed string is
     ''' read as an Int16 length followed by that many characters. A fixed-length one reads as many
     ''' characters as value already holds, so "abc" reads 3.
     ''' </summary>
@@ -297,7 +297,7 @@ Public Module VB6FileMethods
         Dim strLength As Short = 0
 
         AlignToRecordBoundary(fileNumber, recordNumber)
-        If FileSeek6(fileNumber) > LOF6(fileNumber) Then
+        If CheckFileEOF(fileNumber) Then
             value = ""
             Exit Sub
         End If
@@ -487,7 +487,7 @@ Public Module VB6FileMethods
         Else
             For i As Integer = 0 To value.GetUpperBound(0)
                 ' The element's current Value length sets how many characters are read.
-                Functions.CreateInitializeUDT(Of T)(value(i), False)
+                If value(i) Is Nothing Then Functions.CreateInitializeUDT(Of T)(value(i), False)
                 Dim fs As IVB6FixedString = DirectCast(CObj(value(i)), IVB6FixedString)
                 Dim tmp As String = fs.Value
                 FileSystem.FileGet(fileNumber, tmp, , True)
@@ -520,7 +520,7 @@ Public Module VB6FileMethods
         Else
             For j As Integer = 0 To value.GetUpperBound(1)
                 For i As Integer = 0 To value.GetUpperBound(0)
-                    Functions.CreateInitializeUDT(Of T)(value(i, j), False)
+                    If value(i, j) Is Nothing Then Functions.CreateInitializeUDT(Of T)(value(i, j), False)
                     Dim fs As IVB6FixedString = DirectCast(CObj(value(i, j)), IVB6FixedString)
                     Dim tmp As String = fs.Value
                     FileSystem.FileGet(fileNumber, tmp, , True)
@@ -715,7 +715,7 @@ Public Module VB6FileMethods
         If value Is Nothing OrElse CheckFileEOF(fileNumber) Then
         Else
             For i As Integer = 0 To value.GetUpperBound(0)
-                Functions.CreateInitializeUDT(Of IVB6FixedString)(value(i), False)
+                If value(i) Is Nothing Then value(i) = DirectCast(Activator.CreateInstance(fsType), IVB6FixedString)
                 Dim tmp As String = value(i).Value
                 FileSystem.FileGet(fileNumber, tmp, , True)
                 value(i).Value = tmp
@@ -797,6 +797,21 @@ Public Module VB6FileMethods
         Dim temp As String = value.Value
         FileInput6(fileNumber, temp)
         value.Value = temp
+    End Sub
+
+    ''' <summary>
+    ''' A variable typed VB6Variant would otherwise bind to the String overload. The constraints
+    ''' let VB6Variant (an enumerable structure) bind here, while numbers, which widen to
+    ''' VB6Variant too, still reach the Object overload.
+    ''' </summary>
+    Public Sub FileGet6(Of V As {Structure, IEnumerable})(fileNumber As Integer, ByRef value As V, Optional recordNumber As Long = -1)
+        Dim tmp As Object = value
+        FileGet6(fileNumber, tmp, recordNumber)
+        value = DirectCast(tmp, V)
+    End Sub
+
+    Public Sub FilePut6(Of V As {Structure, IEnumerable})(fileNumber As Integer, value As V, Optional recordNumber As Long = -1)
+        FilePut6(fileNumber, CObj(value), recordNumber)
     End Sub
 
     Public Sub FileInput6(fileNumber As Integer, ByRef value As VB6Variant)
@@ -1020,6 +1035,7 @@ Public Module VB6FileMethods
     ''' recordNumber reaches only structure Write calls.
     ''' </summary>
     Public Sub FilePut6(Of T)(fileNumber As Integer, value As T(), Optional recordNumber As Long = -1, Optional arrayIsDynamic As Object = False, Optional stringIsFixedLength As Boolean = False)
+        AlignToRecordBoundary(fileNumber, recordNumber)
         If CBool(arrayIsDynamic) Then FilePutArrayHeader6(fileNumber, value)
         If value Is Nothing Then
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
@@ -1303,8 +1319,10 @@ Public Module VB6FileMethods
     ''' </summary>
     Public Function Loc6(fileNumber As Integer) As Long
         CheckFileNumber(fileNumber)
-        If OpenFileInfos(fileNumber).Mode = OpenMode.Random AndAlso OpenFileInfos(fileNumber).RecordLength > 0 Then
-            Loc6 = CLng(FileSystem.Loc(fileNumber) / OpenFileInfos(fileNumber).RecordLength)
+        If OpenFileInfos(fileNumber).Mode = OpenMode.Random Then
+            ' The number of the last record read or written: the record that holds the last byte.
+            Dim recordLen As Integer = GetRecordLength(fileNumber)
+            Loc6 = (FileSystem.Loc(fileNumber) + recordLen - 1) \ recordLen
         Else
             Loc6 = FileSystem.Loc(fileNumber)
         End If

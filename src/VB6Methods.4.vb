@@ -288,7 +288,6 @@ Partial Public Module VB6Methods
     Public Function FileDateTime6(pathName As String) As Date
         ' Directories are answered with their creation time.
         If Directory.Exists(pathName) Then
-            If Path.IsPathRooted(pathName) Then VB6Errors.FileNotFound(Nothing)
             Return Directory.GetCreationTime(pathName)
         Else
             Return VB.FileDateTime(pathName)

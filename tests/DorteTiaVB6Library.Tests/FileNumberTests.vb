@@ -69,6 +69,15 @@ Public Class FileNumberTests
         Assert.Equal(43, value)
         FileGet6(n, value, 1)
         Assert.Equal(42, value)
+        Assert.Equal(1L, Loc6(n))
+        FilePut6(n, New Integer() {7, 8, 9}, 2)
+        Dim numbers(2) As Integer
+        FileGet6(n, numbers, 2)
+        Assert.Equal({7, 8, 9}, numbers)
+        Dim text As String = Space(2)
+        FileGet6(n, text, 5)
+        Assert.Equal("", text)
+        Assert.True(EOF6(n))
         FileClose6(n)
     End Sub
 
@@ -107,6 +116,42 @@ Public Class FileNumberTests
     End Sub
 
     <Fact>
+    Public Sub BinaryReadsStopAtTheEnd()
+        Dim file As String = Path.Combine(folder, "end.dat")
+        Dim n As Integer = FreeFile6()
+        FileOpen6(n, file, OpenMode.Binary)
+        Dim typed As VB6Variant = CVar6(5S)
+        FilePut6(n, typed)
+        FileClose6(n)
+        Assert.Equal(New Byte() {2, 0, 5, 0}, IO.File.ReadAllBytes(file))
+        FileOpen6(n, file, OpenMode.Binary)
+        Dim back As New VB6Variant
+        FileGet6(n, back)
+        Assert.Equal(5S, back.Value)
+        Dim count As Short = 99
+        FileGet6(n, count)
+        Assert.Equal(0S, count)
+        Dim held As Object = CVar6(True)
+        FileGet6(n, held)
+        Assert.True(IsEmpty6(held))
+        FileClose6(n)
+
+        IO.File.WriteAllText(file, "abcdef")
+        FileOpen6(n, file, OpenMode.Binary)
+        Dim pieces As New List(Of String), text As String = Space(2)
+        Do While Not EOF6(n) AndAlso pieces.Count < 5
+            FileGet6(n, text)
+            pieces.Add(text)
+        Loop
+        Assert.Equal({"ab", "cd", "ef", ""}, pieces)
+        FileSeek6(n, 1)
+        Dim texts As VB6FixedString() = {New VB6FixedString(3), New VB6FixedString(3)}
+        FileGet6(n, texts)
+        Assert.Equal({"abc", "def"}, texts.Select(Function(t) t.Value))
+        FileClose6(n)
+    End Sub
+
+    <Fact>
     Public Sub FileStatementsWorkByPath()
         Dim sub1 As String = Path.Combine(folder, "sub")
         MkDir6(sub1)
@@ -114,6 +159,7 @@ Public Class FileNumberTests
         FileCopy6(Path.Combine(sub1, "a.txt"), Path.Combine(sub1, "b.txt"))
         IO.File.WriteAllText(Path.Combine(sub1, "c.log"), "")
         Assert.Equal(3L, FileLen6(Path.Combine(sub1, "b.txt")))
+        Assert.Equal(Directory.GetCreationTime(sub1), FileDateTime6(sub1))
         Dim found As New List(Of String) From {Dir6(Path.Combine(sub1, "*.txt"))}
         found.Add(Dir6())
         Assert.Equal("", Dir6())
