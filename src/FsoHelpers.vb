@@ -4,7 +4,7 @@ Friend Class FsoHelpers
 
 	''' <summary>
 	''' Returns False without assigning sourceFolder or wildcards when source has no * or ?.
-	''' Otherwise it splits at the last backslash, so "C:\tmp\*.txt" gives "C:\tmp\" and "*.txt".
+	''' Otherwise it splits at the last backslash or slash, so "C:\tmp\*.txt" gives "C:\tmp\" and "*.txt".
 	''' </summary>
 	Public Shared Function ContainsWildcards(ByVal source As String, ByRef sourceFolder As String, ByRef wildcards As String) As Boolean
 		If Not source.Contains("*") AndAlso Not source.Contains("?") Then
@@ -74,9 +74,8 @@ Friend Class FsoHelpers
 	End Sub
 
 	Public Shared Sub ExtractPathAndFileName(ByVal source As String, ByRef path As String, ByRef fileName As String)
-		' With no backslash, index is -1, so path is empty and fileName is the whole source.
-		' Forward slashes are not split on.
-		Dim index As Integer = source.LastIndexOf("\")
+		' With no backslash or slash, index is -1, so path is empty and fileName is the whole source.
+		Dim index As Integer = source.LastIndexOfAny({"\"c, "/"c})
 		path = source.Substring(0, index + 1)
 		fileName = source.Substring(index + 1)
 	End Sub

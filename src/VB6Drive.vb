@@ -66,9 +66,9 @@ Public Class VB6Drive
     End Property
     Public ReadOnly Property Path As String
         Get
-            ' A drive name "c:\" gives "C:". This is also the default member and the ToString
-            ' result.
-            Path = m_DriveInfo.Name.Substring(0, 2).ToUpper
+            ' A drive name "c:\" gives "C:", and a mount point such as "/" is its own path. This
+            ' is also the default member and the ToString result.
+            Path = If(m_DriveInfo.Name Like "?:*", m_DriveInfo.Name.Substring(0, 2).ToUpper, m_DriveInfo.Name)
         End Get
     End Property
     Public ReadOnly Property RootFolder As VB6Folder

@@ -89,8 +89,9 @@ Public Class VB6FileSystemObject
                 Err.Raise(76)
             End If
         Else
-            ' Without wildcards, destination names the copy itself, not its parent. Unlike
-            ' CopyFile, no source name is appended.
+            ' Without wildcards, destination names the copy itself, unless it ends in a path
+            ' separator: then it names the folder to copy into, under the source's name.
+            If destination.EndsWith("\") OrElse destination.EndsWith("/") Then destination = Path.Combine(destination, New DirectoryInfo(source).Name)
             My.Computer.FileSystem.CopyDirectory(source, destination, overWriteFiles)
         End If
     End Sub

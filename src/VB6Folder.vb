@@ -227,10 +227,10 @@ Public Class VB6Folder
     ''' Creates a specified file name and returns a <see cref="VB6TextStream"/> that can be used to read from or write to the file.
     ''' </summary>
     Public Function CreateTextFile(fileName As String, Optional overwrite As Boolean = True, Optional unicode As Boolean = False) As VB6TextStream
-        ' fileName is passed as given; this folder's path is not prepended.
+        ' The file is created in this folder.
         EnsureFolderIsValid()
         Dim textStream As VB6TextStream = New VB6TextStream()
-        textStream.CreateTextFile(fileName, overwrite, unicode)
+        textStream.CreateTextFile(IO.Path.Combine(Me.Path, fileName), overwrite, unicode)
         Return textStream
     End Function
 

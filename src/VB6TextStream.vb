@@ -24,8 +24,9 @@ Public Class VB6TextStream
     Public ReadOnly Property AtEndOfLine As Boolean
         Get
             ' Peek gives -1 at end of stream, so this is True only when the next character is a
-            ' carriage return (code 13).
-            Return m_StreamReader.Peek() = 13 'PRQA S 2437 ' [Functions always return a value.]
+            ' carriage return (code 13) or a line feed (code 10).
+            Dim nextChar As Integer = m_StreamReader.Peek()
+            Return nextChar = 13 OrElse nextChar = 10 'PRQA S 2437 ' [Functions always return a value.]
         End Get
     End Property
 
@@ -159,7 +160,7 @@ Public Class VB6TextStream
         Dim openAccess As FileAccess = IOMode2FileAccess(ioMode)
         Dim openShare As FileShare = IOMode2FileShare(ioMode)
         m_FileStream = File.Open(fileName, openMode, openAccess, openShare)
-        CreateStreamReaderAndWriter(ioMode) 'PRQA S 2888 ' [Default branches are allowed.]
+        CreateStreamReaderAndWriter(ioMode, format = Scripting.Tristate.TristateTrue) 'PRQA S 2888 ' [Default branches are allowed.]
     End Sub
 
     Friend Sub OpenTextFile(fileName As String, Optional ioMode As Scripting.IOMode = Scripting.IOMode.ForReading, Optional create As Boolean = False, Optional format As Scripting.Tristate = Scripting.Tristate.TristateFalse)
@@ -172,7 +173,7 @@ Public Class VB6TextStream
         Dim openAccess As FileAccess = IOMode2FileAccess(ioMode)
         Dim openShare As FileShare = IOMode2FileShare(ioMode)
         m_FileStream = File.Open(fileName, openMode, openAccess, openShare)
-        CreateStreamReaderAndWriter(ioMode) 'PRQA S 2888 ' [Default branches are allowed.]
+        CreateStreamReaderAndWriter(ioMode, format = Scripting.Tristate.TristateTrue) 'PRQA S 2888 ' [Default branches are allowed.]
     End Sub
 
     Public Function Read(characters As Integer) As String
@@ -182,8 +183,9 @@ Public Class VB6TextStream
         End If
 
         Dim c As Char() = New Char(characters - 1) {} 'PRQA S 2368
-        m_StreamReader.Read(c, 0, characters)
-        Dim result As String = New String(c)
+        ' Near the end fewer characters may be read; only those are returned.
+        Dim count As Integer = m_StreamReader.Read(c, 0, characters)
+        Dim result As String = New String(c, 0, count)
         m_Buffer.Append(result)
         Return result
     End Function

@@ -47,6 +47,14 @@ Public Class FileSystemObjectTests
         fso.DeleteFile(windowsFolder & "\t\s2\*.txt")
         fso.DeleteFolder(windowsFolder & "\t\s*")
         Assert.Empty(Directory.GetFileSystemEntries(Path.Combine(folder, "t")))
+
+        ' The paths that BuildPath and Folder.Path give here use "/".
+        fso.CopyFile(fso.BuildPath(folder, "*.txt"), fso.GetFolder(Path.Combine(folder, "t")).Path & "/")
+        Assert.True(IO.File.Exists(Path.Combine(folder, "t", "x.txt")))
+        fso.CopyFolder(Path.Combine(folder, "s2"), Path.Combine(folder, "t") & "/")
+        Assert.True(IO.File.Exists(Path.Combine(folder, "t", "s2", "x.txt")))
+        fso.GetFolder(folder).CreateTextFile("infolder.txt").Close()
+        Assert.True(IO.File.Exists(Path.Combine(folder, "infolder.txt")))
     End Sub
 
     <Fact>
@@ -57,6 +65,8 @@ Public Class FileSystemObjectTests
         Assert.True(drive.IsReady)
         Assert.True(drive.TotalSize >= drive.FreeSpace)
         Assert.Equal("/", drive.RootFolder.Path)
+        Assert.Equal("/", drive.Path)
+        Assert.Equal(35601, RaisedError(Function() fso.Drives("z")))
     End Sub
 
     <Fact>
@@ -82,6 +92,21 @@ Public Class FileSystemObjectTests
         reader.SkipLine()
         Assert.Equal("cde", reader.ReadAll())
         reader.Close()
+        reader = fso.OpenTextFile(file)
+        Assert.Equal("ab", reader.Read(2))
+        Assert.True(reader.AtEndOfLine)
+        reader.SkipLine()
+        Assert.Equal("cde", reader.Read(5))
+        reader.Close()
+        Dim wide As String = Path.Combine(folder, "w.txt")
+        writer = fso.OpenTextFile(wide, Scripting.IOMode.ForWriting, True, Scripting.Tristate.TristateTrue)
+        writer.Write("q")
+        writer.Close()
+        Assert.Equal(New Byte() {&HFF, &HFE, &H71, 0}, IO.File.ReadAllBytes(wide))
+        writer = fso.GetFile(wide).OpenAsTextStream(Scripting.IOMode.ForAppending, Scripting.Tristate.TristateTrue)
+        writer.Write("z")
+        writer.Close()
+        Assert.Equal("qz", IO.File.ReadAllText(wide))
         Assert.Equal(53, RaisedError(Function() fso.OpenTextFile(Path.Combine(folder, "missing.txt"))))
     End Sub
 
