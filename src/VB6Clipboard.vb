@@ -55,11 +55,11 @@ Public Class VB6Clipboard
     End Function
 
     ''' <summary>
-    ''' A negative format, including the default -1, skips the mapping and uses the overload
-    ''' without a format.
+    ''' The default -1 skips the mapping and uses the overload without a format; any other
+    ''' format, vbCFRTF (-16639) among them, goes through the mapping.
     ''' </summary>
     Public Function GetText(Optional format As Integer = -1) As String
-        If format < 0 Then
+        If format = -1 Then
             Return My.Computer.Clipboard.GetText()
         Else
             Return My.Computer.Clipboard.GetText(ClipboardConstant2TextDataFormat(format))
@@ -78,7 +78,7 @@ Public Class VB6Clipboard
     End Sub
 
     Public Sub SetText(str As String, Optional format As Integer = -1)
-        If format >= 0 Then
+        If format <> -1 Then
             My.Computer.Clipboard.SetText(str, ClipboardConstant2TextDataFormat(format))
         Else
             My.Computer.Clipboard.SetText(str)

@@ -276,9 +276,10 @@ Partial Public Module VB6Methods
     End Function
 
     Public Function DoEvents6() As Integer
-        ' No messages are pumped. The overload with milliseconds only blocks the calling
-        ' thread for that long.
-        Return 0
+        ' Pending messages are processed, and the number of open forms is returned. The
+        ' overload with milliseconds first blocks the calling thread for that long.
+        Application.DoEvents()
+        Return Application.OpenForms.Count
     End Function
     Public Function DoEvents6(milliseconds As Integer) As Integer
         Threading.Thread.Sleep(milliseconds)

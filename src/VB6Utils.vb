@@ -285,13 +285,13 @@ Public Class VB6Utils
         ' Get inherited events
         If field Is Nothing Then
             ' GetField with NonPublic does not return private fields declared on base classes, so
-            ' up to two base levels are searched by hand.
+            ' up to two base levels are searched by hand, as far as there are any.
             srcType = srcType.BaseType
             field = srcType.GetField(eventFieldName, fieldFlags)
             If field Is Nothing Then
                 field = srcType.GetField(eventName, fieldFlags)
             End If
-            If field Is Nothing Then
+            If field Is Nothing AndAlso srcType.BaseType IsNot Nothing Then
                 srcType = srcType.BaseType
                 field = srcType.GetField(eventFieldName, fieldFlags)
                 If field Is Nothing Then

@@ -102,13 +102,16 @@ Public Class Printer
         CurrentY += TextHeight("X")
     End Sub
 
-    ' A negative column moves to the next print zone; Tab(n) moves to column n.
+    ' A negative column moves to the next print zone; Tab(n) moves to column n, on the next line
+    ' when the current position is already past it.
     Public Sub DoPrintTab(column As Integer)
         Dim columnWidth As Single = TextWidth("0")
         If column < 0 Then
             CurrentX = (Math.Floor(CurrentX / (columnWidth * ZoneColumns)) + 1) * columnWidth * ZoneColumns
         Else
-            CurrentX = Math.Max(column - 1, 0) * columnWidth
+            Dim x As Single = Math.Max(column - 1, 0) * columnWidth
+            If x < CurrentX Then CurrentY += TextHeight("X")
+            CurrentX = x
         End If
     End Sub
 
@@ -125,6 +128,8 @@ Public Class Printer
     End Sub
 
     Public Sub EndDoc()
+        ' A page begun by NewPage and left empty is not printed.
+        If pages.Count > 1 AndAlso pages.Last().Count = 0 Then pages.RemoveAt(pages.Count - 1)
         Dim pageIndex As Integer = 0
         Using document As New PrintDocument()
             document.PrinterSettings = settings
@@ -150,10 +155,13 @@ Public Class Printer
         Return Measure(text).Height
     End Function
 
+    ' Trailing spaces are measured too, as they take room on the line.
     Private Function Measure(text As String) As SizeF
-        Using image As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(image)
+        Using image As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(image),
+              format As New StringFormat(StringFormat.GenericTypographic)
+            format.FormatFlags = format.FormatFlags Or StringFormatFlags.MeasureTrailingSpaces
             g.PageUnit = GraphicsUnit.Point
-            Dim size As SizeF = g.MeasureString(text, textFont, PointF.Empty, StringFormat.GenericTypographic)
+            Dim size As SizeF = g.MeasureString(text, textFont, PointF.Empty, format)
             Return New SizeF(size.Width * TwipsPerPoint, size.Height * TwipsPerPoint)
         End Using
     End Function

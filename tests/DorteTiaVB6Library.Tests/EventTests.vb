@@ -34,8 +34,9 @@ Public Class EventTests
         Dim x As Integer = 1
         VB6ByrefIntegerEventDispatcher.Raise(source, "Change", x)
         Assert.Equal(42, x)
-        ' An event that nobody handles raises nothing.
+        ' An event that nobody handles raises nothing, nor does one the component doesn't declare.
         VB6EventDispatcher.Raise(source, "Silent")
+        VB6Utils.DispatchEvent(source, "Nope", 1)
     End Sub
 
     <Fact>

@@ -14,6 +14,20 @@ Public Class WinFormsTests
         Assert.True(Clipboard6.GetFormat(VBRUN.ClipBoardConstants.vbCFBitmap))
         Clipboard6.Clear()
         Assert.False(Clipboard6.GetFormat(VBRUN.ClipBoardConstants.vbCFText))
+        Clipboard6.SetText("{\rtf1 delta}", VBRUN.ClipBoardConstants.vbCFRTF)
+        Assert.True(Clipboard6.GetFormat(VBRUN.ClipBoardConstants.vbCFRTF))
+    End Sub
+
+    <Fact>
+    Public Sub DoEventsRunsPendingMessages()
+        Using form As New Form
+            form.Show()
+            Dim ran As Integer = 0
+            form.BeginInvoke(Sub() ran += 1)
+            form.BeginInvoke(Sub() ran += 1)
+            Assert.Equal(1, DoEvents6())
+            Assert.Equal(2, ran)
+        End Using
     End Sub
 
     <Fact>
@@ -30,6 +44,9 @@ Public Class WinFormsTests
         Printer6.Print("x" & vbCrLf)
         Assert.Equal(0.0F, Printer6.CurrentX)
         Assert.Equal(Printer6.TextHeight("X"), Printer6.CurrentY, 1)
+        Assert.True(Printer6.TextWidth("7 ") > Printer6.TextWidth("7"))
+        Printer6.Print("ABCDEFGHIJKLMNOP", TAB(3))
+        Assert.Equal(2 * Printer6.TextHeight("X"), Printer6.CurrentY, 1)
         Printer6.KillDoc()
         Assert.Equal(0.0F, Printer6.CurrentY)
         Dim unnamed = CType(Activator.CreateInstance(GetType(VB6Printer), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {""}, Nothing), VB6Printer)
@@ -41,7 +58,9 @@ Public Class WinFormsTests
         ' cups-pdf writes each job into the PDF folder of the user who printed it.
         Dim output As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         Dim before As New HashSet(Of String)(If(Directory.Exists(output), Directory.GetFiles(output), {}))
-        Printer6.Print("Hello")
+        Printer6.Print("Hello" & vbCrLf, 7, 8)
+        ' A page begun last and left empty isn't printed.
+        Printer6.NewPage()
         Printer6.EndDoc()
         Dim written As String = Nothing
         For attempt As Integer = 1 To 100
@@ -51,10 +70,15 @@ Public Class WinFormsTests
         Next
         Assert.NotNull(written)
         Threading.Thread.Sleep(500)
-        Using pdftotext As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & written & """ -") With {.RedirectStandardOutput = True, .UseShellExecute = False})
-            Assert.Contains("Hello", pdftotext.StandardOutput.ReadToEnd())
-        End Using
+        Assert.Matches("Hello\s+7 +8", Run("pdftotext", """" & written & """ -"))
+        Assert.Matches("Pages: +1\n", Run("pdfinfo", """" & written & """"))
     End Sub
+
+    Private Function Run(command As String, arguments As String) As String
+        Using tool As Process = Process.Start(New ProcessStartInfo(command, arguments) With {.RedirectStandardOutput = True, .UseShellExecute = False})
+            Return tool.StandardOutput.ReadToEnd()
+        End Using
+    End Function
 
     <Fact>
     Public Sub MsgBoxWaitsForItsAnswer()
