@@ -284,7 +284,7 @@ Partial Public Structure VB6Variant
                 If (CanConvertToSingle(num)) Then
                     s1 = CSng(Value) : Return CType(s1.CompareTo(CSng(num)), VB6Variant)
                 Else
-                    s1 = CSng(Value) : Return CType(s1.CompareTo(num), VB6Variant)
+                    Return CType(CDbl(Value).CompareTo(num), VB6Variant)
                 End If
             Case VariantType.[Double]
                 d1 = CDbl(Value) : Return CType(d1.CompareTo(num), VB6Variant)
@@ -292,7 +292,7 @@ Partial Public Structure VB6Variant
                 If (CanConvertToDecimal(num)) Then
                     d = CDec(Value) : Return CType(d.CompareTo(CDec(num)), VB6Variant)
                 Else
-                    d = CDec(Value) : Return CType(d.CompareTo(num), VB6Variant)
+                    Return CType(CDbl(Value).CompareTo(num), VB6Variant)
                 End If
             Case VariantType.[Date]
                 d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(num), VB6Variant)
@@ -362,7 +362,7 @@ Partial Public Structure VB6Variant
                 If (Value Is Nothing OrElse Value.ToString.Length = 0) Then
                     Return CType(1, VB6Variant)
                 ElseIf (Me.IsNumeric) Then
-                    d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(num), VB6Variant)
+                    d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(VB6Methods.CDbl6(num)), VB6Variant)
                 ElseIf (Not VB6Methods.IsDate6(Value)) Then
                     Return CType(Value.ToString.CompareTo(num.ToString), VB6Variant)
                 Else
@@ -370,7 +370,7 @@ Partial Public Structure VB6Variant
                     Return CType(dt1.CompareTo(num), VB6Variant)
                 End If
             Case VariantType.Object
-                d1 = VB6Methods.CDbl6(GetNumericValue()) : Return CType(d1.CompareTo(num), VB6Variant)
+                d1 = VB6Methods.CDbl6(GetNumericValue()) : Return CType(d1.CompareTo(VB6Methods.CDbl6(num)), VB6Variant)
             Case Else
                 d1 = VB6Methods.CDbl6(Value) : Return CType(d1.CompareTo(VB6Methods.CDbl6(num)), VB6Variant)
         End Select
@@ -477,9 +477,9 @@ Partial Public Structure VB6Variant
 
                         Return CompareTo(VB6Methods.CDbl6(var.GetNumericValue()))
                     Case VariantType.[Single]
-                        Return CompareTo(CSng(var.Value))
+                        Return CompareTo(CSng(var.GetNumericValue()))
                     Case VariantType.[Decimal], VariantType.Currency
-                        Return CompareTo(CDec(var.Value))
+                        Return CompareTo(CDec(var.GetNumericValue()))
                     Case VariantType.[String], VariantType.Char
                         Return CompareTo(VB6Methods.CStr6(var.GetStringValue))
 
@@ -488,9 +488,8 @@ Partial Public Structure VB6Variant
                         If dt Is Nothing Then
                             VB6Errors.TypeMismatch(Nothing) : Return Nothing
                         End If
-                        ' The left value's IComparable receives the right-hand holder itself, not
-                        ' var.Value.
-                        Return CType(dt.CompareTo(var), VB6Variant)
+                        ' The left value's IComparable receives the right-hand value.
+                        Return CType(dt.CompareTo(var.Value), VB6Variant)
 
                 End Select
         End Select

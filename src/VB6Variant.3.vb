@@ -346,7 +346,7 @@ Partial Public Structure VB6Variant
             Case VariantType.Integer
                 Return CInt(var.Value) + CInt(num)
             Case VariantType.Long
-                Return CLng(var.Value) + CULng(num)
+                Return CLng(var.Value) + CLng(num)
             Case VariantType.Single
                 Return CSng(var.Value) + CSng(num)
             Case VariantType.Double
@@ -461,7 +461,7 @@ Partial Public Structure VB6Variant
             Case VariantType.Null
                 Return var
             Case VariantType.Byte
-                Return CULng(CByte(var.Value)) + CLng(num)
+                Return CByte(var.Value) + CLng(num)
             Case VariantType.Short, VariantType.Boolean 'Boolean is bitwise (0xFFFF)
                 ' Short plus Long widens to Long.
                 Return CShort(var.Value) + num

@@ -221,8 +221,8 @@ Partial Public Structure VB6Variant
 
             Case VariantType.Date
                 If IsNumeric6(str) Then
-                    ' Both separators are stripped before parsing, so "1,000" adds 1000 days.
-                    str = str.Replace(".", "").Replace(",", "")
+                    ' The group separator is stripped before parsing, so "1,000" adds 1000 days.
+                    str = str.Replace(Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator, "")
                     Return CType(CDate([var].Value).AddDays(CDbl(str)), VB6Variant)
                 End If
 

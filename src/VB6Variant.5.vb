@@ -653,7 +653,7 @@ Partial Public Structure VB6Variant
                 ' 0.3333333333333333333333333333. Without it, the result is a Double near
                 ' 0.3333333333333333.
                 If TreatCurrencyAsDecimal Then
-                    Return New VB6Variant(CDec(var.Value) / num, VariantType.Decimal)
+                    Return New VB6Variant(CDec6(var.Value) / num, VariantType.Decimal)
 
                 Else
                     Return New VB6Variant(StrToDbl(var.Value) / CDbl(num), VariantType.Double)

@@ -47,7 +47,7 @@ Partial Public Structure VB6Variant
                 ' off, it yields a Double of about 0.333333333333333, and the Decimal numerator
                 ' loses digits beyond Double precision.
                 If TreatCurrencyAsDecimal Then ' treat Currency as Decimal
-                    Return New VB6Variant(Decimal.Divide(num, CDec(([var].Value))), Microsoft.VisualBasic.VariantType.Decimal)
+                    Return New VB6Variant(Decimal.Divide(num, CDec6([var].Value)), Microsoft.VisualBasic.VariantType.Decimal)
                 Else
                     Return New VB6Variant((CDbl(num) / CDbl6([var].Value)), Microsoft.VisualBasic.VariantType.Double)
                 End If
@@ -575,7 +575,7 @@ Partial Public Structure VB6Variant
                 _Result = var
             Case Microsoft.VisualBasic.VariantType.Short, Microsoft.VisualBasic.VariantType.Integer,
                  Microsoft.VisualBasic.VariantType.Single, Microsoft.VisualBasic.VariantType.Double, Microsoft.VisualBasic.VariantType.Currency, Microsoft.VisualBasic.VariantType.Date
-                _Result = New VB6Variant(CDbl([var].Value) ^ CDbl(var2.Value))
+                _Result = New VB6Variant(CDbl6([var].Value) ^ CDbl(var2.Value))
             ' Only the base goes through StrToDbl. The exponent is always converted with CDbl,
             ' even when it is a string.
             Case Microsoft.VisualBasic.VariantType.String

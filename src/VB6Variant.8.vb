@@ -34,9 +34,7 @@ Partial Public Structure VB6Variant
             Case VariantType.Char : VB6Errors.TypeMismatch(Nothing) : Return Nothing
             ' Byte times Byte stays Byte, so 16 * 16 = 256 already overflows.
             Case VariantType.Byte : Return CType(CByte(var.Value) * num, VB6Variant) ' checked, can produce overflow
-            ' Long times ULong widens to Decimal in Visual Basic, so this product is computed in
-            ' Decimal and cannot overflow Long.
-            Case VariantType.Long : Return CType(CLng(var.Value) * CULng(num), VB6Variant)
+            Case VariantType.Long : Return CType(CLng(var.Value) * num, VB6Variant) ' checked, can produce overflow
             Case Else : VB6Errors.TypeMismatch(Nothing) : Return Nothing
         End Select
     End Operator
@@ -55,7 +53,7 @@ Partial Public Structure VB6Variant
 
     Public Shared Operator *(var As VB6Variant, num As Short) As VB6Variant
         Select Case var.VarType
-            Case VariantType.Empty : Return CType(0I * num, VB6Variant) ' checked, can produce overflow
+            Case VariantType.Empty : Return CType(0S * num, VB6Variant) ' checked, can produce overflow
             Case VariantType.Null : Return var
             ' Short times Short stays Short, so 300 * 200 = 60000 overflows the 32767 limit.
             Case VariantType.Short, VariantType.Boolean : Return CType(CShort(var.Value) * num, VB6Variant) ' checked, can produce overflow
@@ -122,9 +120,7 @@ Partial Public Structure VB6Variant
             Case VariantType.String : Return CType(StrToDbl(var.Value) * num, VB6Variant)
             Case VariantType.Object, VariantType.Error, VariantType.Variant, VariantType.DataObject : VB6Errors.TypeMismatch(Nothing) : Return Nothing
             Case VariantType.Char : VB6Errors.TypeMismatch(Nothing) : Return Nothing
-            ' A ULong operand times a Long operand is computed in Decimal, so this branch does not
-            ' overflow the way the Long branch does.
-            Case VariantType.Byte : Return CType(CULng(CByte(var.Value)) * num, VB6Variant)
+            Case VariantType.Byte : Return CType(CByte(var.Value) * num, VB6Variant) ' checked, can produce overflow
             Case VariantType.Long : Return CType(CLng(var.Value) * num, VB6Variant) ' checked, can produce overflow
             Case Else : VB6Errors.TypeMismatch(Nothing) : Return Nothing
         End Select
@@ -147,9 +143,8 @@ Partial Public Structure VB6Variant
             Case VariantType.Integer : Return CType(CType(CInt(var.Value), Single) * num, VB6Variant)
             Case VariantType.Single : Return CType(CSng(var.Value) * num, VB6Variant)
             Case VariantType.Double : Return CType(CDbl(var.Value) * num, VB6Variant)
-            ' The result is always Double, whatever TreatCurrencyAsDecimal says. The Currency
-            ' value first passes through Single.
-            Case VariantType.Currency : Return CType(CDbl(CSng(CDec(var.Value)) * num), VB6Variant) ' precision loss only if Currency is treated as Decimal
+            ' The result is always Double, whatever TreatCurrencyAsDecimal says.
+            Case VariantType.Currency : Return CType(CDbl(var.Value) * num, VB6Variant) ' precision loss only if Currency is treated as Decimal
             Case VariantType.Date : Return CType(VB6Methods.CDbl6(var.Value) * num, VB6Variant)
             Case VariantType.String : Return CType(StrToDbl(var.Value) * num, VB6Variant)
             Case VariantType.Object, VariantType.Error, VariantType.Variant, VariantType.DataObject : VB6Errors.TypeMismatch(Nothing) : Return Nothing

@@ -296,7 +296,7 @@ Partial Public Structure VB6Variant
 
     Public Function ToDate() As DateTime
         Select Case VarType
-            Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean
+            Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean, VariantType.Currency
                 ' Numbers count days from the fixed base date, and any fraction becomes the time
                 ' of day: 1.5 gives the base plus one day and twelve hours.
                 Return New DateTime(599264352000000000L).AddDays(CDbl(Value))
@@ -304,7 +304,7 @@ Partial Public Structure VB6Variant
                 Return VB6Methods.CDate6(Value)
             Case VariantType.Date
                 Return CDate(Value)
-            Case VariantType.Currency, VariantType.Error, VariantType.Object, VariantType.DataObject, VariantType.Char, VariantType.Variant
+            Case VariantType.Error, VariantType.Object, VariantType.DataObject, VariantType.Char, VariantType.Variant
                 VB6Errors.TypeMismatch(Nothing)
                 ' This fallback is returned only if TypeMismatch returns instead of raising.
                 Return New DateTime(599264352000000000L)
@@ -335,10 +335,10 @@ Partial Public Structure VB6Variant
         Select Case VarType
             Case VariantType.Empty
                 Return 0
-            Case VariantType.Null, VariantType.Error, VariantType.Object, VariantType.DataObject, VariantType.Currency, VariantType.Char, VariantType.Variant
+            Case VariantType.Null, VariantType.Error, VariantType.Object, VariantType.DataObject, VariantType.Char, VariantType.Variant
                 VB6Errors.TypeMismatch(Nothing)
                 Return 0
-            Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean
+            Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean, VariantType.Currency
                 Return CDbl(Value)
             Case VariantType.Date
                 ' The time of day is kept as the fraction of the day count.

@@ -1,5 +1,10 @@
 Imports Xunit
 
+<VB6Object("Tests.Gauge", DefaultMember:="Level")>
+Public Class Gauge
+    Public Property Level As Double = 2
+End Class
+
 Public Class VariantTests
     <Fact>
     Public Sub VariantValuesReportTheirType()
@@ -45,6 +50,26 @@ Public Class VariantTests
         Assert.Equal(True, (CVar6(True) And CVar6(True)).Value)
         Assert.Equal(False, (CVar6(False) Or CVar6(False)).Value)
         Assert.Equal(False, (CVar6(True) Xor CVar6(True)).Value)
+        Assert.Equal(#1/2/2020 12:00:00 PM#, (CVar6(#1/1/2020#) + "1.5").Value)
+        Assert.Equal(9.0, (CVar6(#1/2/1900#) ^ CVar6(2)).Value)
+        Assert.Equal(#1/8/2020#, (CVar6(#1/10/2020#) - CVar6(2D)).Value)
+        Assert.Equal(#1/1/1900#, CVar6(2D).ToDate())
+        Assert.Equal(246913.578, (CVar6(123456.789D) * 2.0F).Value)
+        VB6Variant.TreatCurrencyAsDecimal = True
+        Try
+            Assert.Equal(1D, (3D / CVar6(#1/2/1900#)).Value)
+            Assert.Equal(1D, (CVar6(#1/2/1900#) / 3D).Value)
+        Finally
+            VB6Variant.TreatCurrencyAsDecimal = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ComparisonsConvertDatesAndDefaultMembers()
+        Assert.Equal(-1, CInt(CVar6("2").CompareTo(#1/2/1900#).Value))
+        Assert.Equal(-1, CInt(CVar6(New Gauge()).CompareTo(#1/2/1900#).Value))
+        Assert.True(CBool(CVar6(1.5F) < CVar6(New Gauge())))
+        Assert.True(CBool(CVar6(New Version(1, 0)) < CVar6(New Version(2, 0))))
     End Sub
 
     <Fact>
