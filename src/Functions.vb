@@ -123,7 +123,7 @@ Friend Module Functions
    Public Function DeleteBeforeSubstring(text As String, substring As String) As String
       Dim pos As Integer = text.IndexOf(substring)
       If pos >= 0 Then
-         text = text.Substring(pos + 1)
+         text = text.Substring(pos + substring.Length)
       End If
       Return text
    End Function

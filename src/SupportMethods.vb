@@ -45,7 +45,7 @@ Public Class SupportMethods
                 Select Case Style
                     Case "s", "S" : networkFormat = "%s"
                     Case "n", "N" : networkFormat = "%m"
-                    Case "h", "H" : networkFormat = "%h"
+                    Case "h", "H" : networkFormat = "%H"
                     Case "d", "D" : networkFormat = "%d"
                     Case "m", "M" : networkFormat = "%M"
                     ' Returns the day of the year, so the first of February gives "32".
@@ -119,7 +119,7 @@ Public Class SupportMethods
                 networkFormat = networkFormat.Replace("Y", "y")
                 ' Each unescaped q is replaced by the quarter digit, escaped so ToString emits
                 ' it literally. For a May value, "yyyy q" becomes "yyyy \2".
-                If networkFormat.Contains("q") Then
+                If networkFormat.ToLower().Contains("q") Then
                     Dim quarter As String = SupportMethods.GetQuarter(value)
                     networkFormat = Regex.Replace(networkFormat, "((?<!\\)[Qq])", "\" + quarter)
                 End If

@@ -413,8 +413,8 @@ Partial Public Module VB6Methods
             ElseIf year >= 30 AndAlso year <= 99 Then
                 year += 1900
             End If
-            ' A day that does not exist in the month, such as "Feb 30, 2020", makes the
-            ' DateTime constructor throw ArgumentOutOfRangeException.
+            ' A day that does not exist in the month, such as "Feb 30, 2020", is no date.
+            If day < 1 OrElse day > DateTime.DaysInMonth(year, month) Then Return False
             dateValue = New DateTime(year, month, day)
             Return True
         End If
@@ -543,7 +543,7 @@ Partial Public Module VB6Methods
     Public Sub LSet6(ByRef var As String, value As String)
         ' Pads value with spaces to var's previous length: var "abcde" with value "xy" gives
         ' "xy   ". Both arguments must be non-Nothing here.
-        var = value.PadRight(var.Length)
+        var = value.PadRight(var.Length).Substring(0, var.Length)
     End Sub
     Public Sub LSet6(ByRef var As String, value As Object)
         LSet6(var, FixNullString(value))
@@ -552,7 +552,7 @@ Partial Public Module VB6Methods
         ' Copies source's marshaled bytes into a TDest. The buffer is sized by source, so
         ' TDest must not marshal to more bytes.
         Dim bytes As IntPtr = Runtime.InteropServices.Marshal.AllocHGlobal(VB.Len(source))
-        Runtime.InteropServices.Marshal.StructureToPtr(source, bytes, True)
+        Runtime.InteropServices.Marshal.StructureToPtr(source, bytes, False)
         dest = CType(Runtime.InteropServices.Marshal.PtrToStructure(bytes, GetType(TDest)), TDest)
         Runtime.InteropServices.Marshal.FreeHGlobal(bytes)
     End Sub
@@ -693,7 +693,7 @@ Partial Public Module VB6Methods
 
     Public Sub RSet6(ByRef var As String, value As String)
         ' Right-aligns with leading spaces: var "abcde" with value "xy" gives "   xy".
-        var = value.PadLeft(var.Length)
+        var = value.PadLeft(var.Length).Substring(0, var.Length)
     End Sub
     Public Sub RSet6(ByRef var As String, value As Object)
         RSet6(var, FixNullString(value))
@@ -811,8 +811,8 @@ Partial Public Module VB6Methods
 
     Private Function StrConv6(value As Byte(), convType As VBA.VbStrConv, Optional localeID As Integer = 0) As Byte()
         Dim destOffset As Integer = 0
-        ' With neither vbUnicode nor vbFromUnicode set, Nothing is returned.
-        Dim bytes As Byte() = Nothing
+        ' With neither vbUnicode nor vbFromUnicode set, the bytes are returned as given.
+        Dim bytes As Byte() = value
         If (convType And VBA.VbStrConv.vbUnicode) <> 0 Then
             ' force conversion from MBCS to Unicode
             ReDim bytes(value.Length * 2 - 1)

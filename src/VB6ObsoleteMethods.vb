@@ -54,9 +54,8 @@ Public Module VB6ObsoleteMethods
     '''<exclude/>
     <Obsolete("The InputB function isn't supported. The InputB6 replacement method behave like InputString, except it takes the length in bytes instead of characters.")>
     Public Function InputB6(ByVal number As Integer, ByVal filenum As Integer) As String
-        ' number / 2 is a Double, and CInt rounds halves to even. 4 bytes read 2 characters, 3
-        ' bytes read 2, and 5 bytes also read 2.
-        Return FileSystem.InputString(filenum, CInt(number / 2))
+        ' Whole characters are read: 4 bytes read 2 characters, 3 bytes read 1, and 5 bytes read 2.
+        Return FileSystem.InputString(filenum, number \ 2)
     End Function
 
     '''<exclude/>
@@ -98,6 +97,7 @@ Public Module VB6ObsoleteMethods
         Dim searchBytes As Byte() = Encoding.Unicode.GetBytes(search)
         ' A non-empty search always encodes to at least 2 bytes, so the inner loop always runs
         ' and a first-byte hit alone never counts as a match.
+        If start > bytes.Length Then Return 0
         Dim index As Integer = Array.IndexOf(bytes, searchBytes(0), start - 1)
         While index <> -1
             For b As Integer = 1 To searchBytes.Length - 1
@@ -120,9 +120,8 @@ Public Module VB6ObsoleteMethods
     <Obsolete("The LeftB function isn't supported. The LeftB6 replacement method behaves like Left, " &
         "except it takes the length in bytes instead of characters.")>
     Public Function LeftB6(ByVal text As String, ByVal length As Integer) As String
-        ' Halves with banker's rounding: 3 bytes keep 2 characters, 5 bytes also keep 2, and 6
-        ' bytes keep 3.
-        Return Left(text, CInt(length / 2))
+        ' Whole characters are kept: 3 bytes keep 1 character, 5 bytes keep 2, and 6 bytes keep 3.
+        Return Left(text, length \ 2)
     End Function
 
     <Obsolete("The LenB function isn't supported. The LenB6 replacement method returns twice the number of the " &
@@ -150,14 +149,14 @@ Public Module VB6ObsoleteMethods
     Public Function MidB6(ByVal text As String, ByVal start As Integer) As String
         ' Maps a 1-based byte start to a character start: byte 1 gives character 1, byte 3
         ' gives 2, and byte 5 gives 3.
-        Return Mid(text, CInt((start + 1) / 2))
+        Return Mid(text, (start + 1) \ 2)
     End Function
 
     <Obsolete("The MidB function isn't supported. The MidB6 replacement method behaves like Mid, except it takes the start argument in bytes instead of characters.")>
     Public Function MidB6(ByVal text As String, ByVal start As Integer, ByVal length As Integer) As String
-        ' Start maps as in the overload above, and length halves with banker's rounding, so
+        ' Start maps as in the overload above, and length counts whole characters, so
         ' MidB6(s, 3, 4) returns characters 2 to 3.
-        Return Mid(text, CInt((start + 1) / 2), CInt(length / 2))
+        Return Mid(text, (start + 1) \ 2, length \ 2)
     End Function
 
     ''' <summary>

@@ -481,7 +481,7 @@ Public Module VB6Support
         Try
             ' A value CDbl cannot convert is reported as a type mismatch; Nothing converts to 0.
             Return Div6(CDbl(num1), CDbl(num2))
-        Catch ex As Exception
+        Catch ex As InvalidCastException
             VB6Errors.TypeMismatch(Nothing)
             Return 0
         End Try
