@@ -413,6 +413,8 @@ Partial Public Class VB6Array(Of T)
 	''' </summary>
 	''' <param name="bounds">Array bounds are specified as lower1, [upper1], [lower2], [upper2], [lower3], [upper3]</param>
 	Public Sub ReDimPreserve(ByVal ParamArray bounds() As Integer) Implements IVB6Array.ReDimPreserve
+		' An array built without bounds has nothing to keep, so it is just dimensioned.
+		If Rank = 0 Then [ReDim](bounds) : Return
 		' The division is floating point, so an odd number of bounds never equals the rank and
 		' is rejected.
 		If bounds.Length / 2 <> Rank Then VB6Errors.SubscriptOutOfRange(Nothing)

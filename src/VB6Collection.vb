@@ -153,8 +153,8 @@ Public Class VB6Collection(Of T)
         Dim v As IEnumerator(Of T) = Nothing
         Dim kv As IEnumerator(Of T) = Nothing
         If keys IsNot Nothing Then
-            Using k As IEnumerator(Of String) = keys.GetEnumerator()
-                kv = values.GetEnumerator()
+            Using k As IEnumerator(Of String) = keys.GetEnumerator(), vk As IEnumerator(Of T) = values.GetEnumerator()
+                kv = vk
                 While kv.MoveNext
                     If k.MoveNext Then
                         Me.Add(kv.Current, k.Current)
@@ -341,6 +341,7 @@ Public Class VB6Collection(Of T)
         While i.MoveNext
             i16List.Add(i.Current)
         End While
+        i.Dispose()
         i16List.Sort()
         i16List.Reverse()
         For Each index In i16List
@@ -358,6 +359,7 @@ Public Class VB6Collection(Of T)
             ' anything is removed.
             i16List.Add(CShort(i.Current))
         End While
+        i.Dispose()
         RemoveRange(i16List)
     End Sub
 

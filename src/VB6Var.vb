@@ -168,9 +168,8 @@ Public Class VB6Var
         End Sub
         Public Sub Remove(key)
             key = VB6SpecialMethods.GetDefaultMember6(key)
-            ' TypeOf matches exact types only. A Long or Short position goes to the error branch
-            ' and removes nothing.
-            If TypeOf key Is Integer Then
+            ' Any numeric value other than a String is a 1-based position, as in Item.
+            If IsNumeric(key) AndAlso Not TypeOf key Is String Then
                 Col.Remove(CInt(key))
             ElseIf TypeOf key Is String Then
                 Col.Remove(CStr(key))

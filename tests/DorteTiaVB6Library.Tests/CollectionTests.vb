@@ -23,6 +23,11 @@ Public Class CollectionTests
         Dim counted As New VB6Array(Of Integer)(2, 4)
         counted(2) = 1 : counted(3) = 2 : counted(4) = 3
         Assert.Equal({1, 2, 3}, DirectCast(CVarArray6(counted), VB6Variant()).Select(Function(v) CInt(v)))
+        Dim grown As New VB6Array(Of Integer)()
+        grown.ReDimPreserve(1, 2)
+        grown(2) = 5
+        grown.ReDimPreserve(1, 3)
+        Assert.Equal({0, 5, 0}, grown.ToArray())
     End Sub
 
     <Fact>
@@ -61,6 +66,11 @@ Public Class CollectionTests
         col.Add("v", "k9")
         Assert.Equal(5, RaisedError(Sub() col.Add("u", "k8", 9)))
         Assert.Equal(5, RaisedError(Function() col("k8")))
+        Dim runtime As New VB6Var.Collection
+        runtime.Add("a") : runtime.Add("b")
+        Dim position As Object = 1S
+        runtime.Remove(position)
+        Assert.Equal("b", CStr(runtime.Item(1)))
     End Sub
 
     <Fact>
