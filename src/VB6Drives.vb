@@ -21,7 +21,7 @@ Public Class VB6Drives
 
     Default Public Overloads ReadOnly Property Item(key As String) As VB6Drive
         Get
-            key = Functions.FixNullString(key.ToLower)
+            key = Functions.FixNullString(key).ToLower
             If key.Length > 0 Then
                 ' Only the first two characters are kept, so "c:\windows" matches "C:", and
                 ' "c" matches "C:" as a prefix.

@@ -18,11 +18,11 @@ Public Module VB6FileMethods
     ''' <summary>
     ''' en-US, so numbers read from files use "." whatever the thread's culture.
     ''' </summary>
-    <ThreadStatic> Private usCulture As New Globalization.CultureInfo("en-US")
+    Private usCulture As New Globalization.CultureInfo("en-US")
     ''' <summary>
     ''' Matches the leading number of a field that fails to parse as a whole.
     ''' </summary>
-    <ThreadStatic> Private reNumber As New Text.RegularExpressions.Regex("^\s*[+-]?\d+(\.\d+)?([EDed][+-]?\d+)?")
+    Private reNumber As New Text.RegularExpressions.Regex("^\s*[+-]?\d+(\.\d+)?([EDed][+-]?\d+)?")
 
     ''' <summary>
     ''' Per-file state kept beside the runtime's own. Mode is the mode asked for, so it stays Random
@@ -472,9 +472,14 @@ Public Module VB6FileMethods
             ' The first element serves only as the reader. Each element receives the value Read
             ' returns.
             Dim fgp As IVB6FileGetPut = DirectCast(CObj(value(0)), IVB6FileGetPut)
-            For i As Integer = 0 To value.GetUpperBound(0)
-                value(i) = CType(fgp.Read(fileNumber, recordNumber, False, False), T)
-            Next
+            Try
+                StructureNestLevel += 1
+                For i As Integer = 0 To value.GetUpperBound(0)
+                    value(i) = CType(fgp.Read(fileNumber, recordNumber, False, False), T)
+                Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             Try
@@ -1039,9 +1044,15 @@ Public Module VB6FileMethods
         If CBool(arrayIsDynamic) Then FilePutArrayHeader6(fileNumber, value)
         If value Is Nothing Then
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
-            For i As Integer = 0 To value.GetUpperBound(0)
-                DirectCast(CObj(value(i)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
-            Next
+            ' As for a single structure, the raised nest level keeps the fields from realigning.
+            Try
+                StructureNestLevel += 1
+                For i As Integer = 0 To value.GetUpperBound(0)
+                    DirectCast(CObj(value(i)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+                Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             FileSystem.FilePut(fileNumber, DirectCast(value, Array), , False, stringIsFixedLength)

@@ -333,8 +333,10 @@ Public Class VB6FileSystemObject
     ''' </summary>
     Public Function GetTempName() As String
         ' Path.GetTempFileName creates a zero-byte file in the temp folder; only its name is
-        ' returned and the file stays on disk.
-        Return Path.GetFileName(Path.GetTempFileName())
+        ' returned, and the file is removed again.
+        Dim tempFile As String = Path.GetTempFileName()
+        File.Delete(tempFile)
+        Return Path.GetFileName(tempFile)
     End Function
 
     ''' <summary>

@@ -112,6 +112,8 @@ Public Class VB6Folder
     Public ReadOnly Property ParentFolder As VB6Folder
         Get
             EnsureFolderIsValid()
+            ' A drive root has no parent.
+            If m_FolderInfo.Parent Is Nothing Then Return Nothing
             Return New VB6Folder(m_FolderInfo.Parent.FullName)
         End Get
     End Property

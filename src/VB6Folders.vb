@@ -35,8 +35,10 @@ Public Class VB6Folders
         Else
             Directory.CreateDirectory(newFolderPath)
         End If
-        ' The new folder is returned but not added to this collection instance.
-        Return New VB6Folder(newFolderPath)
+        ' The new folder is added to this collection and returned.
+        Dim newFolder As New VB6Folder(newFolderPath)
+        Me.Add(IO.Path.GetFileName(newFolderPath), newFolder)
+        Return newFolder
     End Function
 
     ''' <summary>

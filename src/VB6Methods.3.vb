@@ -23,13 +23,15 @@ Partial Public Module VB6Methods
         ' determine root path
         Dim fileSpec As String = Path.GetFileName(pathName)
         ' The root is the directory part of the pattern, made absolute. A pattern with no
-        ' directory part leaves it empty.
+        ' directory part lists the current directory.
         If Not String.IsNullOrEmpty(pathName) Then
             pathName = Path.GetDirectoryName(pathName)
         End If
         If pathName Is Nothing Then pathName = ""
         If pathName.Length > 0 Then
             pathName = Path.GetFullPath(pathName)
+        Else
+            pathName = Directory.GetCurrentDirectory()
         End If
         ' handle Attributes
         If ((attributes And VB.FileAttribute.Directory) <> 0 _

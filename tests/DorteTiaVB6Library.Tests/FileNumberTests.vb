@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Threading.Tasks
 Imports Xunit
 
 Public Structure Person
@@ -52,6 +53,13 @@ Public Class FileNumberTests
         Assert.Equal("Hello", FileLineInput6(n))
         Assert.True(EOF6(n))
         FileClose6(n)
+        Dim parsed As Double = -1
+        Task.Factory.StartNew(Sub()
+                                  FileOpen6(n, file, OpenMode.Input)
+                                  FileInput6(n, parsed)
+                                  FileClose6(n)
+                              End Sub, TaskCreationOptions.LongRunning).Wait()
+        Assert.Equal(0.0, parsed)
         Assert.Equal(52, RaisedError(Function() EOF6(n)))
         Assert.Equal(53, RaisedError(Sub() FileOpen6(n, Path.Combine(folder, "missing.txt"), OpenMode.Input)))
     End Sub
@@ -112,6 +120,12 @@ Public Class FileNumberTests
         Assert.Equal(bob, record)
         FileGet6(n, record, 1)
         Assert.Equal(ann, record)
+        FilePut6(n, New Person() {ann, bob}, 3)
+        FileGet6(n, record, 3)
+        Assert.Equal(ann, record)
+        Dim people(1) As Person
+        FileGet6(n, people, 3)
+        Assert.Equal({ann, bob}, people)
         FileClose6(n)
     End Sub
 
@@ -171,6 +185,7 @@ Public Class FileNumberTests
         Dim original As String = CurDir6()
         ChDir6(sub1)
         Assert.Equal(sub1, CurDir6())
+        Assert.Equal(".", Dir6("*.*", FileAttribute.Directory))
         ChDir6(original)
         Kill6(Path.Combine(sub1, "*.*"))
         RmDir6(sub1)

@@ -21,6 +21,8 @@ Public Class FileSystemObjectTests
         Assert.Equal(3L, fso.GetFolder(folder).Files("X.TXT").Size)
         Assert.Equal("TXT File", fso.GetFile(file).Type)
         Assert.Equal(folder, fso.GetFile(file).ParentFolder.Path)
+        Assert.Null(fso.GetFolder("/").ParentFolder)
+        Assert.False(IO.File.Exists(Path.Combine(Path.GetTempPath(), fso.GetTempName())))
         Assert.Equal("s1", fso.GetFolder(folder).SubFolders.Add("s1").Name)
         fso.CopyFile(file, Path.Combine(folder, "s1"))
         Assert.True(fso.FileExists(Path.Combine(folder, "s1", "x.txt")))
@@ -67,6 +69,8 @@ Public Class FileSystemObjectTests
         Assert.Equal("/", drive.RootFolder.Path)
         Assert.Equal("/", drive.Path)
         Assert.Equal(35601, RaisedError(Function() fso.Drives("z")))
+        Dim drives As VB6Drives = fso.Drives
+        Assert.Null(drives(CStr(Nothing)))
     End Sub
 
     <Fact>
