@@ -78,23 +78,21 @@ Public Class AssemblyLoader
    End Function
 
    ''' <summary>
-   ''' ThreadStatic gives every thread its own map, so a location recorded on one thread is not seen
-   ''' on another. The property creates the map lazily because a field initializer would run on the
-   ''' first thread only.
+   ''' One map serves every thread, so a location recorded on one thread is seen on another and an
+   ''' assembly loaded there is reused. The property creates the map lazily.
    ''' </summary>
-   <ThreadStatic>
-   Private Shared m_AssemblyInfos As Dictionary(Of Assembly, String)
-   Private Shared ReadOnly Property AssemblyInfos As Dictionary(Of Assembly, String)
+   Private Shared m_AssemblyInfos As Concurrent.ConcurrentDictionary(Of Assembly, String)
+   Private Shared ReadOnly Property AssemblyInfos As Concurrent.ConcurrentDictionary(Of Assembly, String)
       Get
          If m_AssemblyInfos Is Nothing Then
-            m_AssemblyInfos = New Dictionary(Of Assembly, String)
+            Threading.Interlocked.CompareExchange(m_AssemblyInfos, New Concurrent.ConcurrentDictionary(Of Assembly, String), Nothing)
          End If
          Return m_AssemblyInfos
       End Get
    End Property
 
    ''' <summary>
-   ''' Reuses an assembly already recorded for this file on this thread, because every load from
+   ''' Reuses an assembly already recorded for this file, because every load from
    ''' bytes yields a separate assembly whose types do not match an earlier copy. Reading the bytes
    ''' leaves the file unlocked.
    ''' </summary>
@@ -134,7 +132,7 @@ Public Class AssemblyLoader
    ''' </summary>
    Public Shared Sub SetLocation(asm As Assembly, fileName As String)
       If Not AssemblyInfos.ContainsKey(asm) Then
-         AssemblyInfos.Add(asm, fileName)
+         AssemblyInfos.TryAdd(asm, fileName)
       Else
          If Not EqualStrings(AssemblyInfos(asm), fileName) AndAlso VB6SpecialMethods.ConditionalBreak(1) Then
             Debugger.Break()

@@ -57,12 +57,12 @@ Public Class DebugHelpers
         Dim lines() As String = File.ReadAllLines(FIX_FILENAME)
         For ndx As Integer = 0 To lines.Length - 1
           ' The name stops before any spaces that precede the first "=", and the value is the rest
-          ' of the line, untrimmed. "TraceLevel = 3" gives name "TraceLevel" and value " 3". Lines
+          ' of the line, trimmed. "TraceLevel = 3" gives name "TraceLevel" and value "3". Lines
           ' without "=" are skipped.
           Dim match As Match = Regex.Match(lines(ndx), "^(?<name>.+?)\s*=(?<value>.+)$", RegexOptions.IgnoreCase)
           ' The first occurrence of a name wins, and later duplicates are ignored.
           If match.Success AndAlso Not ValueDict.ContainsKey(match.Groups("name").Value) Then
-            ValueDict.Add(match.Groups("name").Value, match.Groups("value").Value)
+            ValueDict.Add(match.Groups("name").Value, match.Groups("value").Value.Trim())
           End If
         Next
       Catch e As Exception
@@ -162,7 +162,7 @@ Public Class DebugHelpers
   ''' </remarks>
   Public Shared Sub ConditionalBreak(level As Integer, message As String)
     Trace(level, message)
-    If VB6SpecialMethods.ConditionalBreak(1) Then
+    If VB6SpecialMethods.ConditionalBreak(level) Then
       System.Diagnostics.Debugger.Break()
     End If
   End Sub
@@ -172,9 +172,9 @@ Public Class DebugHelpers
   End Function
 
   ''' <summary>
-  ''' An empty name returns Nothing, and a number such as "1252" is taken as a code page. Any other
-  ''' unknown name falls back to Encoding.Default. GetEncoding throws for an unknown code page
-  ''' number.
+  ''' An empty name returns Nothing, and a number such as "1252" is taken as a code page. Another
+  ''' name that GetEncoding knows, such as "iso-8859-1", gives that encoding, and any other name
+  ''' falls back to Encoding.Default. GetEncoding throws for an unknown code page number.
   ''' </summary>
   Private Shared Function CreateEncoding(encodingName As String) As Encoding
     Dim codepage As Integer
@@ -189,7 +189,11 @@ Public Class DebugHelpers
         If Integer.TryParse(encodingName, codepage) Then
           Return Encoding.GetEncoding(codepage)
         Else
-          Return Encoding.Default
+          Try
+            Return Encoding.GetEncoding(encodingName)
+          Catch ex As ArgumentException
+            Return Encoding.Default
+          End Try
         End If
     End Select
   End Function

@@ -191,7 +191,7 @@ Public Class VB6App
     Public Sub New(clientAssembly As Assembly, info As Object)
         Me.New()
         m_ClientAssembly = clientAssembly
-        m_Info = Nothing
+        m_Info = info
         If (Not m_PrevInstaceIsValid) Then
             m_PrevInstaceIsValid = True
             Dim created As Boolean = False

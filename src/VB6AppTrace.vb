@@ -114,6 +114,7 @@ Public Class VB6AppTrace
             Dim tr As VB6MethodTrace = currentStack.Pop()
             Me.MethodLevel -= 1
             Me.TraceImplicitExit(tr)
+            Me.ExcludeMode = tr.SaveExcludeMode
         End While
         Dim method As VB6MethodTrace = New VB6MethodTrace(Me, methodName, stack)
         currentStack.Push(method)
@@ -233,13 +234,13 @@ Public Class VB6AppTrace
         OutputDebugString(text)
         'write the string to file if required
         If (Me.Options And AppTraceOptions.OmitFile) = 0 AndAlso Len(Me.TraceFileName) > 0 Then
-            'create the text file if it isn't open
-            If Me.writer Is Nothing Then
-                ' Opened lazily on the first write. This StreamWriter constructor overwrites
-                ' an existing file.
-                Me.writer = New StreamWriter(Me.TraceFileName)
-            End If
             Try
+                'create the text file if it isn't open
+                If Me.writer Is Nothing Then
+                    ' Opened lazily on the first write. This StreamWriter constructor overwrites
+                    ' an existing file; a file that can't be opened is not traced to.
+                    Me.writer = New StreamWriter(Me.TraceFileName)
+                End If
                 'write the string to file
                 Me.writer.WriteLine(text)
                 'flush if not.FastWrite option

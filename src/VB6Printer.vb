@@ -267,8 +267,8 @@ Public Class VB6Printer
     End Sub
 
     Private Sub PrintCore(ParamArray arguments() As Object)
-        ' A call with no arguments prints nothing and leaves the current line open.
-        If arguments Is Nothing OrElse arguments.Length = 0 Then Return
+        ' A call with no arguments ends the current line.
+        If arguments Is Nothing OrElse arguments.Length = 0 Then PrinterObject.DoPrintLine("") : Return
         For Each arg In arguments
             ' A tab value of 0 means the argument is text; any other value is sent as a tab
             ' position instead of text.
@@ -315,9 +315,10 @@ Public Class VB6Printer
     ''' Sets the printer device.
     '''</summary>
     Friend Sub SetPrinterByName(printerName As String)
-        ' Only the stored name changes. It is used the next time PrinterObject has to create
-        ' the component.
+        ' The stored name is used the next time PrinterObject has to create the component, and a
+        ' component already created is switched to it.
         m_DeviceName = printerName
+        If m_Printer IsNot Nothing Then m_Printer.SetPrinterByName(printerName)
     End Sub
 
     '''<summary>

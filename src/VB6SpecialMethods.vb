@@ -95,7 +95,7 @@ Public Module VB6SpecialMethods
         ' the CLIENT code
         ClientAssembly = [assembly]
         ClientProcess = process
-        ClientInfo = Nothing
+        ClientInfo = info
         ' These client values are set only on the first initialization that gets past the
         ' early returns.
         ClientHelpFile = helpFile
@@ -431,11 +431,11 @@ Public Module VB6SpecialMethods
         End If
         Dim type = obj.[GetType]()
         Dim info As MemberInfo = Nothing
-        If Not DefaultMemberInfos.TryGetValue(type, info) Then
+        If type.FullName = "System.__ComObject" Then
+            Throw New ArgumentException("Default member discovery for System.__ComObject objects isn't supported.")
+        ElseIf Not DefaultMemberInfos.TryGetValue(type, info) Then
             info = GetDefaultMemberInfo(type)
             DefaultMemberInfos.Add(type, info)
-        ElseIf type.FullName = "System.__ComObject" Then
-            Throw New ArgumentException("Default member discovery for System.__ComObject objects isn't supported.")
         End If
         Return info
     End Function

@@ -78,7 +78,7 @@ Public Class VB6Utils
                                 If TypesWithProgID.ContainsKey(typeName) Then
                                     TypesWithProgID.Remove(typeName)
                                 End If
-                                typeName = objAttr.AlternateName.ToLower
+                                typeName = existingAttr.AlternateName.ToLower
                                 If TypesWithProgID.ContainsKey(typeName) Then
                                     TypesWithProgID.Remove(typeName)
                                 End If
@@ -202,7 +202,7 @@ Public Class VB6Utils
     Public Shared Sub ParseAssembliesInFolder(folderPath As String, Optional recurse As Boolean = False, Optional searchPattern As String = Nothing)
         If String.IsNullOrEmpty(folderPath) OrElse Not Path.IsPathRooted(folderPath) Then
             ' Use App directory if no path info was specified
-            folderPath = Path.Combine(VB6SpecialMethods.ClientInfo_DirectoryPath, folderPath)
+            folderPath = Path.Combine(VB6SpecialMethods.ClientInfo_DirectoryPath, If(folderPath, ""))
         End If
 
         Dim folderSearchOption = Functions.IIF(recurse, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly)
@@ -343,7 +343,7 @@ Public Class VB6Utils
             If VB6SpecialMethods.ConditionalBreak(DebugEventDispatchers) Then Debugger.Break()
             Try
                 eventHandler.DynamicInvoke(args)
-            Catch ex As Exception
+            Catch ex As TargetInvocationException
                 ' Unwrap exceptions raised in inner event handler(so they can be caught in place by client code)
                 Throw ex.InnerException
             End Try

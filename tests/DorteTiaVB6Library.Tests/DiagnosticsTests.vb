@@ -1,5 +1,6 @@
 Imports System.Drawing
 Imports System.IO
+Imports System.Threading.Tasks
 Imports Xunit
 
 Public Class DiagnosticsTests
@@ -66,6 +67,8 @@ Public Class DiagnosticsTests
         tracer.Dispose()
         Assert.Equal({"--- START -------------------------", "Enter M.F 1, ""a""", "  M.F: inside", "Exit  M.F ",
                       "--- END   -------------------------"}, IO.File.ReadAllLines(file))
+        Dim unwritable As New VB6AppTrace With {.TraceFileName = Path.Combine(file, "no.txt")}
+        unwritable.ExitMethod(unwritable.EnterMethod("M.F"))
         IO.File.Delete(file)
     End Sub
 
@@ -75,6 +78,8 @@ Public Class DiagnosticsTests
         Assert.Equal(5, DebugHelpers.ReadFixValue("X", 5))
         Assert.Contains("loading 7", Traced(Sub() DebugHelpers.Trace(2, "loading {0}", "7")))
         Assert.Equal("", Traced(Sub() DebugHelpers.Trace(4, "too deep")))
+        Assert.Equal(28591, DebugHelpers.FrxFileEncoding(System.Text.Encoding.UTF8).CodePage)
+        Assert.Matches(DebugHelpers.DisabledPragmasRegex, "NullOperandIsError")
     End Sub
 
     <Fact>
@@ -111,6 +116,7 @@ Public Class DiagnosticsTests
         Dim copy = AssemblyLoader.LoadAsBytes(file)
         Assert.Equal("DorteTiaVB6Library", copy.GetName().Name)
         Assert.Equal(file, AssemblyLoader.GetLocation(copy))
+        Assert.Equal(file, Task.Factory.StartNew(Function() AssemblyLoader.GetLocation(copy), TaskCreationOptions.LongRunning).Result)
         Assert.Null(AssemblyLoader.Load("No.Such.Assembly"))
         InitializeLibrary(Nothing, Nothing, "help.chm", 0, 0)
         Assert.Equal("DorteTiaVB6Library", AssemblyLoader.Load("DorteTia.Embedded").GetName().Name)

@@ -47,6 +47,8 @@ Public Class WinFormsTests
         Assert.True(Printer6.TextWidth("7 ") > Printer6.TextWidth("7"))
         Printer6.Print("ABCDEFGHIJKLMNOP", TAB(3))
         Assert.Equal(2 * Printer6.TextHeight("X"), Printer6.CurrentY, 1)
+        Printer6.Print()
+        Assert.Equal(3 * Printer6.TextHeight("X"), Printer6.CurrentY, 1)
         Printer6.KillDoc()
         Assert.Equal(0.0F, Printer6.CurrentY)
         Dim unnamed = CType(Activator.CreateInstance(GetType(VB6Printer), BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {""}, Nothing), VB6Printer)
