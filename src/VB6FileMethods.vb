@@ -508,11 +508,16 @@ Public Module VB6FileMethods
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
             ' Elements go with the first index changing fastest, the order FilePut6 writes.
             Dim fgp As IVB6FileGetPut = DirectCast(CObj(value(0, 0)), IVB6FileGetPut)
-            For j As Integer = 0 To value.GetUpperBound(1)
-                For i As Integer = 0 To value.GetUpperBound(0)
-                    value(i, j) = CType(fgp.Read(fileNumber, recordNumber, False, False), T)
+            Try
+                StructureNestLevel += 1
+                For j As Integer = 0 To value.GetUpperBound(1)
+                    For i As Integer = 0 To value.GetUpperBound(0)
+                        value(i, j) = CType(fgp.Read(fileNumber, recordNumber, False, False), T)
+                    Next
                 Next
-            Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             Try
@@ -1069,11 +1074,16 @@ Public Module VB6FileMethods
         If value Is Nothing Then
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
             ' The first index changes fastest, the order FileGet6 reads.
-            For j As Integer = 0 To value.GetUpperBound(1)
-                For i As Integer = 0 To value.GetUpperBound(0)
-                    DirectCast(CObj(value(i, j)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+            Try
+                StructureNestLevel += 1
+                For j As Integer = 0 To value.GetUpperBound(1)
+                    For i As Integer = 0 To value.GetUpperBound(0)
+                        DirectCast(CObj(value(i, j)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+                    Next
                 Next
-            Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             FileSystem.FilePut(fileNumber, DirectCast(value, Array), , False, stringIsFixedLength)
@@ -1091,13 +1101,18 @@ Public Module VB6FileMethods
         If CBool(arrayIsDynamic) Then FilePutArrayHeader6(fileNumber, value)
         If value Is Nothing Then
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
-            For k As Integer = 0 To value.GetUpperBound(2)
-                For j As Integer = 0 To value.GetUpperBound(1)
-                    For i As Integer = 0 To value.GetUpperBound(0)
-                        DirectCast(CObj(value(i, j, k)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+            Try
+                StructureNestLevel += 1
+                For k As Integer = 0 To value.GetUpperBound(2)
+                    For j As Integer = 0 To value.GetUpperBound(1)
+                        For i As Integer = 0 To value.GetUpperBound(0)
+                            DirectCast(CObj(value(i, j, k)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+                        Next
                     Next
                 Next
-            Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             FileSystem.FilePut(fileNumber, DirectCast(value, Array), , False, stringIsFixedLength)
@@ -1117,15 +1132,20 @@ Public Module VB6FileMethods
         If CBool(arrayIsDynamic) Then FilePutArrayHeader6(fileNumber, value)
         If value Is Nothing Then
         ElseIf Functions.IsUdtTypeRequiringGetPut(GetType(T)) Then
-            For l As Integer = 0 To value.GetUpperBound(3)
-                For k As Integer = 0 To value.GetUpperBound(2)
-                    For j As Integer = 0 To value.GetUpperBound(1)
-                        For i As Integer = 0 To value.GetUpperBound(0)
-                            DirectCast(CObj(value(i, j, k, l)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+            Try
+                StructureNestLevel += 1
+                For l As Integer = 0 To value.GetUpperBound(3)
+                    For k As Integer = 0 To value.GetUpperBound(2)
+                        For j As Integer = 0 To value.GetUpperBound(1)
+                            For i As Integer = 0 To value.GetUpperBound(0)
+                                DirectCast(CObj(value(i, j, k, l)), IVB6FileGetPut).Write(fileNumber, recordNumber, False, False)
+                            Next
                         Next
                     Next
                 Next
-            Next
+            Finally
+                StructureNestLevel -= 1
+            End Try
 
         ElseIf Not Functions.IsFixedStringType(GetType(T)) Then
             FileSystem.FilePut(fileNumber, DirectCast(value, Array), , False, stringIsFixedLength)
