@@ -431,11 +431,11 @@ Public Module VB6SpecialMethods
         End If
         Dim type = obj.[GetType]()
         Dim info As MemberInfo = Nothing
-        If type.FullName = "System.__ComObject" Then
-            Throw New ArgumentException("Default member discovery for System.__ComObject objects isn't supported.")
-        ElseIf Not DefaultMemberInfos.TryGetValue(type, info) Then
+        If Not DefaultMemberInfos.TryGetValue(type, info) Then
             info = GetDefaultMemberInfo(type)
             DefaultMemberInfos.Add(type, info)
+        ElseIf type.FullName = "System.__ComObject" Then
+            Throw New ArgumentException("Default member discovery for System.__ComObject objects isn't supported.")
         End If
         Return info
     End Function
