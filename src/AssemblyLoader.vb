@@ -79,14 +79,11 @@ Public Class AssemblyLoader
 
    ''' <summary>
    ''' One map serves every thread, so a location recorded on one thread is seen on another and an
-   ''' assembly loaded there is reused. The property creates the map lazily.
+   ''' assembly loaded there is reused.
    ''' </summary>
-   Private Shared m_AssemblyInfos As Concurrent.ConcurrentDictionary(Of Assembly, String)
+   Private Shared ReadOnly m_AssemblyInfos As New Concurrent.ConcurrentDictionary(Of Assembly, String)
    Private Shared ReadOnly Property AssemblyInfos As Concurrent.ConcurrentDictionary(Of Assembly, String)
       Get
-         If m_AssemblyInfos Is Nothing Then
-            Threading.Interlocked.CompareExchange(m_AssemblyInfos, New Concurrent.ConcurrentDictionary(Of Assembly, String), Nothing)
-         End If
          Return m_AssemblyInfos
       End Get
    End Property
