@@ -18,59 +18,59 @@ Partial Public Structure VB6Variant
     ''' divisor whose StrToDbl value is 0, goes to RaiseDivisionByZeroError. Object-like types and
     ''' Char are a type mismatch.
     ''' </summary>
-    Public Overloads Shared Operator /(num As Decimal, [var] As VB6Variant) As VB6Variant
-        Dim _CustomType As New VB6Variant()
+    Public Overloads Shared Operator /(num As Decimal, var As VB6Variant) As VB6Variant
+        Dim emptyResult As New VB6Variant()
 
-        Select Case [var].VarType
-            Case Microsoft.VisualBasic.VariantType.Empty
+        Select Case var.VarType
+            Case VariantType.Empty
                 ' Treat Empty as 0
                 ' Will raise an error
-                RaiseDivisionByZeroError(num, [var])
+                RaiseDivisionByZeroError(num, var)
                 ' Runs only if RaiseDivisionByZeroError returns. The caller then gets a type
                 ' mismatch and a default variant, never a quotient.
                 VB6Errors.TypeMismatch(Nothing)
-                Return _CustomType
-            Case Microsoft.VisualBasic.VariantType.Null
-                Return [var]
-            Case Microsoft.VisualBasic.VariantType.Boolean,
-                 Microsoft.VisualBasic.VariantType.Short, Microsoft.VisualBasic.VariantType.Integer, Microsoft.VisualBasic.VariantType.Long,
-                 Microsoft.VisualBasic.VariantType.Byte,
-                 Microsoft.VisualBasic.VariantType.Single, Microsoft.VisualBasic.VariantType.Double, Microsoft.VisualBasic.VariantType.Currency, Microsoft.VisualBasic.VariantType.Date,
-                 Microsoft.VisualBasic.VariantType.String
+                Return emptyResult
+            Case VariantType.Null
+                Return var
+            Case VariantType.Boolean,
+                 VariantType.Short, VariantType.Integer, VariantType.Long,
+                 VariantType.Byte,
+                 VariantType.Single, VariantType.Double, VariantType.Currency, VariantType.Date,
+                 VariantType.String
                 ' Convert to double since string can be something like 1e6
 
-                If StrToDbl([var].Value) = 0 Then
-                    RaiseDivisionByZeroError(num, [var])
+                If StrToDbl(var.Value) = 0 Then
+                    RaiseDivisionByZeroError(num, var)
                 End If
 
                 ' With the flag on, 1D / 3 yields Decimal 0.3333333333333333333333333333. With it
                 ' off, it yields a Double of about 0.333333333333333, and the Decimal numerator
                 ' loses digits beyond Double precision.
                 If TreatCurrencyAsDecimal Then ' treat Currency as Decimal
-                    Return New VB6Variant(Decimal.Divide(num, CDec6([var].Value)), Microsoft.VisualBasic.VariantType.Decimal)
+                    Return New VB6Variant(Decimal.Divide(num, CDec6(var.Value)), VariantType.Decimal)
                 Else
-                    Return New VB6Variant((CDbl(num) / CDbl6([var].Value)), Microsoft.VisualBasic.VariantType.Double)
+                    Return New VB6Variant((CDbl(num) / CDbl6(var.Value)), VariantType.Double)
                 End If
 
-            Case Microsoft.VisualBasic.VariantType.Object,
-                 Microsoft.VisualBasic.VariantType.Error, Microsoft.VisualBasic.VariantType.Variant, Microsoft.VisualBasic.VariantType.DataObject, Microsoft.VisualBasic.VariantType.Char
+            Case VariantType.Object,
+                 VariantType.Error, VariantType.Variant, VariantType.DataObject, VariantType.Char
                 ' Object error.
                 VB6Errors.TypeMismatch(Nothing)
-                Return _CustomType
+                Return emptyResult
 
             ' A Decimal divisor always gives a Decimal result, whatever TreatCurrencyAsDecimal
             ' holds.
-            Case Microsoft.VisualBasic.VariantType.Decimal
-                Dim _DecVal As Decimal = CDec([var].Value)
-                If _DecVal = 0 Then
-                    RaiseDivisionByZeroError(num, [var])
+            Case VariantType.Decimal
+                Dim divisor As Decimal = CDec(var.Value)
+                If divisor = 0 Then
+                    RaiseDivisionByZeroError(num, var)
                 End If
-                Return New VB6Variant(Decimal.Divide(num, _DecVal), Microsoft.VisualBasic.VariantType.Decimal)
+                Return New VB6Variant(Decimal.Divide(num, divisor), VariantType.Decimal)
 
             Case Else
                 ' Unknown type, should never happen.
                 VB6Errors.TypeMismatch(Nothing)
-                Return _CustomType
+                Return emptyResult
 
         End Select
 
@@ -80,124 +80,118 @@ Partial Public Structure VB6Variant
     ''' The string is read with StrToDbl first, so "1e6" divides as 1000000 through the Double
     ''' overload.
     ''' </summary>
-    Public Overloads Shared Operator /([var] As VB6Variant, num As String) As VB6Variant
-        Return [var] / StrToDbl(num)
+    Public Overloads Shared Operator /(var As VB6Variant, num As String) As VB6Variant
+        Return var / StrToDbl(num)
     End Operator
-    Public Overloads Shared Operator /(num As String, [var] As VB6Variant) As VB6Variant
-        Return StrToDbl(num) / [var]
+    Public Overloads Shared Operator /(num As String, var As VB6Variant) As VB6Variant
+        Return StrToDbl(num) / var
     End Operator
     ''' <summary>
     ''' A Char is treated as a one-character string, so "4"c is parsed as 4. The quotient is then
     ''' turned back into text, so these overloads return String, not VB6Variant.
     ''' </summary>
-    Public Overloads Shared Operator /([var] As VB6Variant, str As Char) As String
-        Return CStr([var] / CStr(str))
+    Public Overloads Shared Operator /(var As VB6Variant, str As Char) As String
+        Return CStr(var / CStr(str))
     End Operator
-    Public Overloads Shared Operator /(str As Char, [var] As VB6Variant) As String
-        Return CStr(CStr(str) / [var])
+    Public Overloads Shared Operator /(str As Char, var As VB6Variant) As String
+        Return CStr(CStr(str) / var)
     End Operator
 
     ''' <summary>
     ''' Null on either side is checked before any type dispatch. Null / Empty or Null / 0 therefore
     ''' gives Null, not a division error. The left operand wins when both are Null.
     ''' </summary>
-    Public Overloads Shared Operator /([var] As VB6Variant, var2 As VB6Variant) As VB6Variant
-        Dim _Result As VB6Variant
-        Dim _CustomType As New VB6Variant()
+    Public Overloads Shared Operator /(var As VB6Variant, var2 As VB6Variant) As VB6Variant
+        Dim result As VB6Variant
+        Dim emptyResult As New VB6Variant()
 
-        If [var].IsNull Then
-            _Result = [var]
+        If var.IsNull Then
+            result = var
         ElseIf var2.IsNull Then
-            _Result = var2
+            result = var2
         Else
             ' Most left types are unwrapped to their primitive and passed back into a primitive /
             ' VB6Variant overload, so the divisor's own rules apply there. Only a Decimal left
             ' operand is divided here.
-            Select Case [var].VarType
-                Case Microsoft.VisualBasic.VariantType.Empty
+            Select Case var.VarType
+                Case VariantType.Empty
                     ' Treats Empty as 0.
-                    _Result = (0 / var2)
-                Case Microsoft.VisualBasic.VariantType.Null, Microsoft.VisualBasic.VariantType.Object,
-                     Microsoft.VisualBasic.VariantType.Error, Microsoft.VisualBasic.VariantType.Variant, Microsoft.VisualBasic.VariantType.DataObject, Microsoft.VisualBasic.VariantType.Char
+                    result = (0 / var2)
+                Case VariantType.Null, VariantType.Object,
+                     VariantType.Error, VariantType.Variant, VariantType.DataObject, VariantType.Char
                     ' Object with value handling.
                     VB6Errors.TypeMismatch(Nothing)
-                    _Result = _CustomType
-                Case Microsoft.VisualBasic.VariantType.Short
-                    _Result = CShort([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Integer
-                    _Result = CInt([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Single
-                    _Result = CSng([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Double
-                    _Result = CDbl([var].Value) / var2
+                    result = emptyResult
+                Case VariantType.Short
+                    result = CShort(var.Value) / var2
+                Case VariantType.Integer
+                    result = CInt(var.Value) / var2
+                Case VariantType.Single
+                    result = CSng(var.Value) / var2
+                Case VariantType.Double
+                    result = CDbl(var.Value) / var2
                 ' Currency and Date go through CDbl6 rather than CDbl before dividing.
-                Case Microsoft.VisualBasic.VariantType.Currency
-                    _Result = CDbl6([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Date
-                    _Result = CDbl6([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.String
-                    _Result = StrToDbl([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Boolean
-                    _Result = CBool([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Decimal
+                Case VariantType.Currency
+                    result = CDbl6(var.Value) / var2
+                Case VariantType.Date
+                    result = CDbl6(var.Value) / var2
+                Case VariantType.String
+                    result = StrToDbl(var.Value) / var2
+                Case VariantType.Boolean
+                    result = CBool(var.Value) / var2
+                Case VariantType.Decimal
                     Select Case var2.VarType
                         ' Empty as a divisor counts as 0, so Decimal / Empty goes to the
                         ' division-by-zero error.
-                        Case Microsoft.VisualBasic.VariantType.Empty
+                        Case VariantType.Empty
                             ' Empty is treated as 0, raises error
-                            RaiseDivisionByZeroError([var], var2)
+                            RaiseDivisionByZeroError(var, var2)
                             ' not reached
                             VB6Errors.TypeMismatch(Nothing)
-                            _Result = _CustomType
-                            Exit Select
-                        Case Microsoft.VisualBasic.VariantType.Null, Microsoft.VisualBasic.VariantType.Object,
-                             Microsoft.VisualBasic.VariantType.Error, Microsoft.VisualBasic.VariantType.Variant, Microsoft.VisualBasic.VariantType.DataObject, Microsoft.VisualBasic.VariantType.Char
+                            result = emptyResult
+                        Case VariantType.Null, VariantType.Object,
+                             VariantType.Error, VariantType.Variant, VariantType.DataObject, VariantType.Char
                             ' Object with value handling.
                             VB6Errors.TypeMismatch(Nothing)
-                            _Result = _CustomType
-                            Exit Select
+                            result = emptyResult
                         ' Boolean is included, and CDec(True) is -1, so 10D divided by a True
                         ' variant gives -10D.
-                        Case Microsoft.VisualBasic.VariantType.Short, Microsoft.VisualBasic.VariantType.Integer, Microsoft.VisualBasic.VariantType.Long,
-                             Microsoft.VisualBasic.VariantType.Byte,
-                             Microsoft.VisualBasic.VariantType.Single, Microsoft.VisualBasic.VariantType.Double, Microsoft.VisualBasic.VariantType.Currency, Microsoft.VisualBasic.VariantType.Boolean, Microsoft.VisualBasic.VariantType.Decimal
+                        Case VariantType.Short, VariantType.Integer, VariantType.Long,
+                             VariantType.Byte,
+                             VariantType.Single, VariantType.Double, VariantType.Currency, VariantType.Boolean, VariantType.Decimal
                             ' Manual conversion to prevent error
-                            Dim _DecVal As Decimal = CDec(var2.Value)
-                            If _DecVal = 0 Then
+                            Dim divisor As Decimal = CDec(var2.Value)
+                            If divisor = 0 Then
                                 ' Zero division check in case of integers (throws exception in case of double or single)
-                                RaiseDivisionByZeroError([var], var2)
+                                RaiseDivisionByZeroError(var, var2)
                             End If
-                            _Result = New VB6Variant(Decimal.Divide(CDec([var].Value), _DecVal), Microsoft.VisualBasic.VariantType.Decimal)
-                            Exit Select
+                            result = New VB6Variant(Decimal.Divide(CDec(var.Value), divisor), VariantType.Decimal)
                         ' Date and String divisors go through CDec6 rather than CDec. The zero
                         ' test is made on that converted value.
-                        Case Microsoft.VisualBasic.VariantType.Date,
-                         Microsoft.VisualBasic.VariantType.String
+                        Case VariantType.Date,
+                         VariantType.String
                             ' Manual conversion to prevent error
-                            Dim _DecVal As Decimal = CDec6(var2.Value)
-                            If _DecVal = 0 Then
+                            Dim divisor As Decimal = CDec6(var2.Value)
+                            If divisor = 0 Then
                                 ' Zero division check in case of integers (throws exception in case of double or single)
-                                RaiseDivisionByZeroError([var], var2)
+                                RaiseDivisionByZeroError(var, var2)
                             End If
-                            _Result = New VB6Variant(Decimal.Divide(CDec([var].Value), _DecVal), Microsoft.VisualBasic.VariantType.Decimal)
-                            Exit Select
+                            result = New VB6Variant(Decimal.Divide(CDec(var.Value), divisor), VariantType.Decimal)
                         Case Else
                             VB6Errors.TypeMismatch(Nothing)
-                            _Result = _CustomType
-                            Exit Select
+                            result = emptyResult
                     End Select
-                    Exit Select
-                Case Microsoft.VisualBasic.VariantType.Byte
-                    _Result = CByte([var].Value) / var2
-                Case Microsoft.VisualBasic.VariantType.Long
-                    _Result = CLng([var].Value) / var2
+                Case VariantType.Byte
+                    result = CByte(var.Value) / var2
+                Case VariantType.Long
+                    result = CLng(var.Value) / var2
                 Case Else
                     ' Unknown type.
                     VB6Errors.TypeMismatch(Nothing)
-                    _Result = _CustomType
+                    result = emptyResult
             End Select
         End If
-        Return _Result
+        Return result
     End Operator
 
 
@@ -205,20 +199,20 @@ Partial Public Structure VB6Variant
     ''' Operands that convert to VB6Variant take the variant / variant path, with its Null and Empty
     ''' rules. Anything else is read with StrToDbl and divided as a Double.
     ''' </summary>
-    Public Overloads Shared Operator /([var] As VB6Variant, num As Object) As VB6Variant
+    Public Overloads Shared Operator /(var As VB6Variant, num As Object) As VB6Variant
         Dim numVB6 As New VB6Variant
         If TryCastToVB6Variant(num, numVB6) Then
-            Return [var] / numVB6
+            Return var / numVB6
         Else
-            Return [var] / StrToDbl(num)
+            Return var / StrToDbl(num)
         End If
     End Operator
-    Public Overloads Shared Operator /(num As Object, [var] As VB6Variant) As VB6Variant
+    Public Overloads Shared Operator /(num As Object, var As VB6Variant) As VB6Variant
         Dim numVB6 As New VB6Variant
         If TryCastToVB6Variant(num, numVB6) Then
-            Return numVB6 / [var]
+            Return numVB6 / var
         Else
-            Return StrToDbl(num) / [var]
+            Return StrToDbl(num) / var
         End If
     End Operator
 
@@ -243,11 +237,11 @@ Partial Public Structure VB6Variant
     Public Overloads Shared Operator =(var As VB6Variant, num As Int32) As VB6Variant
         ' A Null comparison result is passed on as Null. Only a non-Null result is read as an
         ' integer and tested against 0.
-        Dim _Result As VB6Variant = var.CompareTo(num)
-        If _Result.IsNull Then
-            Return _Result
+        Dim result As VB6Variant = var.CompareTo(num)
+        If result.IsNull Then
+            Return result
         Else
-            Return CInt(_Result.Value) = 0
+            Return CInt(result.Value) = 0
         End If
     End Operator
     Public Overloads Shared Operator =(num As Int32, var As VB6Variant) As VB6Variant
@@ -313,16 +307,16 @@ Partial Public Structure VB6Variant
     ''' CheckTrueFalseString. True is CShort(True) = -1, and -1 Xor n equals Not n: -1 Xor 5 = -6.
     ''' </summary>
     Public Overloads Shared Operator Xor(var As VB6Variant, num As Boolean) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
         If var.IsNull Then
-            _Result = var
+            result = var
         ElseIf Not num Then
             CheckTrueFalseString(var)
-            _Result = var
+            result = var
         Else
-            _Result = CShort(num) Xor var
+            result = CShort(num) Xor var
         End If
-        Return _Result
+        Return result
     End Operator
     Public Overloads Shared Operator Xor(num As Boolean, var As VB6Variant) As VB6Variant
         Return var Xor num
@@ -369,16 +363,16 @@ Partial Public Structure VB6Variant
     ''' outside the Int32 range overflow in CInt.
     ''' </summary>
     Public Overloads Shared Operator Xor(var As VB6Variant, num As Double) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
         If var.IsNull Then
-            _Result = var
+            result = var
         ElseIf num = 0 Then
             CheckTrueFalseString(var)
-            _Result = var
+            result = var
         Else
-            _Result = CInt(StrToDbl(var)) Xor CInt(num)
+            result = CInt(StrToDbl(var)) Xor CInt(num)
         End If
-        Return _Result
+        Return result
     End Operator
     Public Overloads Shared Operator Xor(num As Double, var As VB6Variant) As VB6Variant
         Return var Xor num
@@ -394,13 +388,13 @@ Partial Public Structure VB6Variant
     ''' then rounded with CInt.
     ''' </summary>
     Public Overloads Shared Operator Xor(var As VB6Variant, num As Date) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
         If var.IsNull Then
-            _Result = var
+            result = var
         Else
-            _Result = CInt(StrToDbl(var)) Xor CInt(CDbl6(num))
+            result = CInt(StrToDbl(var)) Xor CInt(CDbl6(num))
         End If
-        Return _Result
+        Return result
     End Operator
     Public Overloads Shared Operator Xor(num As Date, var As VB6Variant) As VB6Variant
         Return var Xor num
@@ -428,29 +422,29 @@ Partial Public Structure VB6Variant
     ''' </summary>
     Public Overloads Shared Operator Xor(var As VB6Variant, var2 As VB6Variant) As VB6Variant
         If var.VarType = VariantType.Boolean AndAlso var2.VarType = VariantType.Boolean Then Return CBool(var.Value) Xor CBool(var2.Value)
-        Dim _Result As VB6Variant
-        If var.VarType = Microsoft.VisualBasic.VariantType.Boolean AndAlso Not CBool(var.Value) Then
+        Dim result As VB6Variant
+        If var.VarType = VariantType.Boolean AndAlso Not CBool(var.Value) Then
             ' False Xor var2 = var2
             StrToDbl(var2)
-            _Result = var2
-        ElseIf var2.VarType = Microsoft.VisualBasic.VariantType.Boolean AndAlso Not CBool(var2.Value) Then
+            result = var2
+        ElseIf var2.VarType = VariantType.Boolean AndAlso Not CBool(var2.Value) Then
             ' var Xor False = var
             StrToDbl(var)
-            _Result = var
+            result = var
         ElseIf var.IsNumeric AndAlso CDbl(var.Value) = 0 Then
             ' 0 Xor var2 = var2
-            _Result = var2
+            result = var2
         ElseIf var2.IsNumeric AndAlso CDbl(var2.Value) = 0 Then
             ' var Xor 0 = var
-            _Result = var
+            result = var
         ElseIf var.IsNull OrElse var2.IsNull Then
-            _Result = [Null]
+            result = [Null]
         Else
             ' Both sides are rounded to Int32 with CInt, so fractional operands lose their
             ' fraction before the bitwise Xor.
-            _Result = CInt(StrToDbl(var)) Xor CInt(StrToDbl(var2))
+            result = CInt(StrToDbl(var)) Xor CInt(StrToDbl(var2))
         End If
-        Return _Result
+        Return result
     End Operator
 
 
@@ -458,16 +452,16 @@ Partial Public Structure VB6Variant
     ''' Convertible operands use the variant Xor variant rules. Anything else is read with StrToDbl
     ''' and handled by the Double overload.
     ''' </summary>
-    Public Overloads Shared Operator Xor([var] As VB6Variant, obj As Object) As VB6Variant
+    Public Overloads Shared Operator Xor(var As VB6Variant, obj As Object) As VB6Variant
         Dim numVB6 As New VB6Variant
         If TryCastToVB6Variant(obj, numVB6) Then
-            Return [var] Xor numVB6
+            Return var Xor numVB6
         Else
-            Return [var] Xor StrToDbl(obj)
+            Return var Xor StrToDbl(obj)
         End If
     End Operator
-    Public Overloads Shared Operator Xor(obj As Object, [var] As VB6Variant) As VB6Variant
-        Return [var] Xor obj
+    Public Overloads Shared Operator Xor(obj As Object, var As VB6Variant) As VB6Variant
+        Return var Xor obj
     End Operator
 
     ' Exponentiation operator
@@ -516,25 +510,25 @@ Partial Public Structure VB6Variant
     ''' raised to 2.0 gives 10000.
     ''' </summary>
     Public Overloads Shared Operator ^(var As VB6Variant, num As Double) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
         If var.IsNull Then
-            _Result = var
+            result = var
         Else
-            _Result = CDbl(StrToDbl(var)) ^ CDbl(num)
+            result = CDbl(StrToDbl(var)) ^ CDbl(num)
         End If
-        Return _Result
+        Return result
     End Operator
     ''' <summary>
     ''' A Null exponent returns Null. Otherwise the exponent is read with StrToDbl.
     ''' </summary>
     Public Overloads Shared Operator ^(num As Double, var As VB6Variant) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
         If var.IsNull Then
-            _Result = var
+            result = var
         Else
-            _Result = num ^ CDbl(StrToDbl(var))
+            result = num ^ CDbl(StrToDbl(var))
         End If
-        Return _Result
+        Return result
     End Operator
     Public Overloads Shared Operator ^(var As VB6Variant, num As Decimal) As VB6Variant
         Return var ^ CDbl(num)
@@ -555,59 +549,59 @@ Partial Public Structure VB6Variant
         Return CStr(CStr(str) ^ var)
     End Operator
     Public Overloads Shared Operator ^(var As VB6Variant, var2 As VB6Variant) As VB6Variant
-        Dim _Result As VB6Variant
+        Dim result As VB6Variant
 
         ' A Null exponent is checked before the base. Empty ^ Null therefore gives Null and never
         ' reaches the Empty ^ Empty error.
-        If var2.VarType = Microsoft.VisualBasic.VariantType.Null Then
+        If var2.VarType = VariantType.Null Then
             ' Null handling. Returns Null.
-            _Result = var2
-            Return _Result
+            result = var2
+            Return result
         End If
         Select Case var.VarType
-            Case Microsoft.VisualBasic.VariantType.Empty
+            Case VariantType.Empty
                 ' Treats Empty as 0.
-                If var2.VarType = Microsoft.VisualBasic.VariantType.Empty Then
+                If var2.VarType = VariantType.Empty Then
                     Err.Raise(6, Nothing, Nothing, Nothing, Nothing)
                 End If
-                _Result = New VB6Variant(0)
-            Case Microsoft.VisualBasic.VariantType.Null
-                _Result = var
-            Case Microsoft.VisualBasic.VariantType.Short, Microsoft.VisualBasic.VariantType.Integer,
-                 Microsoft.VisualBasic.VariantType.Single, Microsoft.VisualBasic.VariantType.Double, Microsoft.VisualBasic.VariantType.Currency, Microsoft.VisualBasic.VariantType.Date
-                _Result = New VB6Variant(CDbl6([var].Value) ^ CDbl(var2.Value))
+                result = New VB6Variant(0)
+            Case VariantType.Null
+                result = var
+            Case VariantType.Short, VariantType.Integer,
+                 VariantType.Single, VariantType.Double, VariantType.Currency, VariantType.Date
+                result = New VB6Variant(CDbl6(var.Value) ^ CDbl(var2.Value))
             ' Only the base goes through StrToDbl. The exponent is always converted with CDbl,
             ' even when it is a string.
-            Case Microsoft.VisualBasic.VariantType.String
-                _Result = New VB6Variant(StrToDbl(var.Value) ^ CDbl(var2.Value))
+            Case VariantType.String
+                result = New VB6Variant(StrToDbl(var.Value) ^ CDbl(var2.Value))
             ' Byte, Long, Boolean and Decimal bases land here and are converted with CDbl, so a
             ' True base counts as -1.
             Case Else
                 ' Other types.
-                _Result = New VB6Variant(CDbl([var].Value) ^ CDbl(var2.Value))
+                result = New VB6Variant(CDbl(var.Value) ^ CDbl(var2.Value))
         End Select
-        Return _Result
+        Return result
     End Operator
 
 
-    Public Overloads Shared Operator ^([var] As VB6Variant, num As Object) As VB6Variant
+    Public Overloads Shared Operator ^(var As VB6Variant, num As Object) As VB6Variant
         Dim numVB6 As New VB6Variant
         If TryCastToVB6Variant(num, numVB6) Then
-            Return [var] ^ numVB6
+            Return var ^ numVB6
         Else
-            Return [var] ^ StrToDbl(num)
+            Return var ^ StrToDbl(num)
         End If
     End Operator
     ''' <summary>
     ''' Mirrors the variant ^ Object overload with the operands kept in order. Exponentiation is not
     ''' symmetric, so the object stays the base.
     ''' </summary>
-    Public Overloads Shared Operator ^(num As Object, [var] As VB6Variant) As VB6Variant
+    Public Overloads Shared Operator ^(num As Object, var As VB6Variant) As VB6Variant
         Dim numVB6 As New VB6Variant
         If TryCastToVB6Variant(num, numVB6) Then
-            Return numVB6 ^ [var]
+            Return numVB6 ^ var
         Else
-            Return StrToDbl(num) ^ [var]
+            Return StrToDbl(num) ^ var
         End If
     End Operator
 
@@ -615,8 +609,8 @@ Partial Public Structure VB6Variant
     ''' AndAlso and OrElse call this on the left operand to decide whether to short-circuit. The
     ''' result is the negation of the variant's CBool conversion.
     ''' </summary>
-    Public Shared Operator IsFalse([var] As VB6Variant) As Boolean
-        If CBool([var]) Then
+    Public Shared Operator IsFalse(var As VB6Variant) As Boolean
+        If CBool(var) Then
             Return False
         End If
         Return True
@@ -700,11 +694,11 @@ Partial Public Structure VB6Variant
         Return var.CompareTo(var2) > 0
     End Operator
 
-    Public Overloads Shared Operator >([var] As VB6Variant, obj As Object) As VB6Variant
-        Return [var].CompareTo(obj) > 0
+    Public Overloads Shared Operator >(var As VB6Variant, obj As Object) As VB6Variant
+        Return var.CompareTo(obj) > 0
     End Operator
-    Public Overloads Shared Operator >(obj As Object, [var] As VB6Variant) As VB6Variant
-        Return [var].CompareTo(obj) < 0
+    Public Overloads Shared Operator >(obj As Object, var As VB6Variant) As VB6Variant
+        Return var.CompareTo(obj) < 0
     End Operator
 
     ''' <summary>

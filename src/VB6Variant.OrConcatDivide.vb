@@ -192,12 +192,12 @@ Partial Public Structure VB6Variant
 
     Public Shared Operator &(var As VB6Variant, num As Object) As String
 
-        Dim num2 As New VB6Variant
+        Dim numVB6 As New VB6Variant
 
         ' A variant passed as Object goes through the variant/variant overload and keeps its
         ' Empty and Null handling. Other values go through FixNullString.
-        If TryCastToVB6Variant(num, num2) Then
-            Return var & num2
+        If TryCastToVB6Variant(num, numVB6) Then
+            Return var & numVB6
 
         Else
             Return var & Functions.FixNullString(num)
@@ -208,10 +208,10 @@ Partial Public Structure VB6Variant
 
     Public Shared Operator &(num As Object, var As VB6Variant) As String
 
-        Dim num2 As New VB6Variant
+        Dim numVB6 As New VB6Variant
 
-        If TryCastToVB6Variant(num, num2) Then
-            Return num2 & var
+        If TryCastToVB6Variant(num, numVB6) Then
+            Return numVB6 & var
 
         Else
             Return Functions.FixNullString(num) & var

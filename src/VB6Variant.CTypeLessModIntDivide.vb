@@ -107,7 +107,7 @@ Partial Public Structure VB6Variant
         If var.IsNumeric = False AndAlso var.IsEmpty = False Then
             Return CDate6(var.Value)
         Else
-            Return New Date(1899, 12, 30).AddDays(CDbl6(var))
+            Return EmptyDate6.AddDays(CDbl6(var))
         End If
     End Operator
     Shared Widening Operator CType(ByVal var As VB6Variant) As String
