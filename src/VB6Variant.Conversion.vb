@@ -299,7 +299,7 @@ Partial Public Structure VB6Variant
             Case VariantType.Byte, VariantType.Short, VariantType.Integer, VariantType.Long, VariantType.Single, VariantType.Double, VariantType.Decimal, VariantType.Boolean, VariantType.Currency
                 ' Numbers count days from the fixed base date, and any fraction becomes the time
                 ' of day: 1.5 gives the base plus one day and twelve hours.
-                Return New DateTime(599264352000000000L).AddDays(CDbl(Value))
+                Return EmptyDate6.AddDays(CDbl(Value))
             Case VariantType.String
                 Return VB6Methods.CDate6(Value)
             Case VariantType.Date
@@ -307,10 +307,10 @@ Partial Public Structure VB6Variant
             Case VariantType.Error, VariantType.Object, VariantType.DataObject, VariantType.Char, VariantType.Variant
                 VB6Errors.TypeMismatch(Nothing)
                 ' This fallback is returned only if TypeMismatch returns instead of raising.
-                Return New DateTime(599264352000000000L)
+                Return EmptyDate6
             Case Else
                 VB6Errors.TypeMismatch(Nothing)
-                Return New DateTime(599264352000000000L)
+                Return EmptyDate6
         End Select
     End Function
 
@@ -354,7 +354,7 @@ Partial Public Structure VB6Variant
     End Function
 
     Private Shared Function ToNumber(ByVal value As Date) As Double
-        Return value.Subtract(New DateTime(599264352000000000L)).Days
+        Return value.Subtract(EmptyDate6).Days
     End Function
 
     Public Overrides Function ToString() As String

@@ -705,9 +705,9 @@ Public Module VB6VariantMethods
   ''' <summary>
   ''' Checks whether a ValueType or value-based type is empty
   ''' </summary>
-  Public Function IsEmpty6(ByVal [var] As VB6Variant) As Boolean
+  Public Function IsEmpty6(ByVal var As VB6Variant) As Boolean
     ' This overload is chosen at compile time when the argument's static type is VB6Variant.
-    Return [var].IsEmpty
+    Return var.IsEmpty
   End Function
 
 #End Region
@@ -962,9 +962,9 @@ Public Module VB6VariantMethods
   ''' <summary>
   ''' Checks whether a value is a DbNull or Null value
   ''' </summary>
-  Public Function IsNull6(ByVal [var] As VB6Variant) As Boolean
+  Public Function IsNull6(ByVal var As VB6Variant) As Boolean
     ' This overload is chosen at compile time when the argument's static type is VB6Variant.
-    Return [var].IsNull
+    Return var.IsNull
   End Function
 
   ''' <summary>
@@ -1006,9 +1006,9 @@ Public Module VB6VariantMethods
   ''' well. But strings are not objects in VB6 why this method returns False
   ''' for strings or the MissingNull6 string.
   ''' </remarks>
-  Public Function IsObject6(ByVal [var] As VB6Variant) As Boolean
+  Public Function IsObject6(ByVal var As VB6Variant) As Boolean
     ' This overload is chosen at compile time when the argument's static type is VB6Variant.
-    Return IsObject6(CObj([var]))
+    Return IsObject6(CObj(var))
   End Function
 
   Public Function IsObject6(ByVal value As String) As Boolean

@@ -17,10 +17,10 @@ Partial Public Structure VB6Variant
             ' Arrays are cloned so the new holder does not share storage with the source. The
             ' clone is shallow, so element objects are still shared.
             If (var.IsArray) Then
-                Me.Value = DirectCast(DirectCast(var.Value, Array).Clone(), Object)
+                Me.Value = DirectCast(var.Value, Array).Clone()
                 Me.Type = GetVarType(var.Value.GetType())
             ElseIf (Not var.IsEmpty) Then
-                Me.Value = DirectCast(var.Value, Object)
+                Me.Value = var.Value
                 Me.Type = var.VarType
             Else
                 Me.Type = VariantType.UserDefinedType : Me.Value = ""
@@ -30,12 +30,12 @@ Partial Public Structure VB6Variant
                 (Not value.Equals(VB6VariantMethods.Empty6) AndAlso Not value.Equals(VB6VariantMethods.Null6) AndAlso Not value.Equals(VB6VariantMethods.Missing6))) Then
 
             Me.Type = GetVarType(value.GetType)
-            Me.Value = DirectCast(value, Object)
+            Me.Value = value
 
         ElseIf (VB6VariantMethods.IsEmpty6(value)) Then
             Me.Type = VariantType.UserDefinedType : Me.Value = ""
         ElseIf (VB6VariantMethods.IsNull6(value)) Then
-            Me.Type = VariantType.Null : Me.Value = DirectCast(value, Object)
+            Me.Type = VariantType.Null : Me.Value = value
         ElseIf (VB6VariantMethods.IsMissing6(value)) Then
             ' This marker text must stay identical to the one the String constructor tests, or a
             ' Missing value would come back as a plain String.
@@ -45,9 +45,9 @@ Partial Public Structure VB6Variant
             Me.Type = VariantType.[Error]
         ElseIf (TypeOf value Is System.Array) Then
             Me.Type = GetVarType(value.GetType)
-            Me.Value = DirectCast(DirectCast(value, Array).Clone(), Object)
+            Me.Value = DirectCast(value, Array).Clone()
         Else
-            Me.Type = GetVarType(value.GetType) : Me.Value = DirectCast(value, Object)
+            Me.Type = GetVarType(value.GetType) : Me.Value = value
         End If
 
     End Sub
@@ -61,7 +61,7 @@ Partial Public Structure VB6Variant
     Public Sub New(value As System.Array, ty As System.Type)
         ' Unlike New(Object), this does not clone the array, so later changes by the caller show
         ' through this holder.
-        Me.Value = DirectCast(value, Object)
+        Me.Value = value
         Me.Type = GetVarType(ty) Or VariantType.Array
     End Sub
 
@@ -73,7 +73,7 @@ Partial Public Structure VB6Variant
         ElseIf (("(Empty Value)" & vbVerticalTab & vbFormFeed).Equals(str)) Then
             Me.Type = VariantType.UserDefinedType : Me.Value = ""
         ElseIf (Not ("(Missing Value)" & vbVerticalTab & vbFormFeed).Equals(str)) Then
-            Me.Type = VariantType.String : Me.Value = DirectCast(str, Object)
+            Me.Type = VariantType.String : Me.Value = str
         Else
             Me.Type = VariantType.[Error] : Me.Value = "(Missing Value)" & vbVerticalTab & vbFormFeed
         End If
@@ -146,7 +146,7 @@ Partial Public Structure VB6Variant
         If TypeOf obj Is VB6Variant Then
             With DirectCast(obj, VB6Variant)
                 If (.IsNull) Then Return True
-                obj = DirectCast(.Value, Object)
+                obj = .Value
             End With
         End If
 
