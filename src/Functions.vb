@@ -281,7 +281,7 @@ Friend Module Functions
             Case "integer", "int16", "int32", "int64", "long", "single", "double", "byte", "decimal", "short" : defValue = CByte(0)
             Case "boolean" : defValue = False
             ' This is the zero point of OLE Automation dates, DateTime.FromOADate(0).
-            Case "date", "datetime" : defValue = #12/30/1899#
+            Case "date", "datetime" : defValue = EmptyDate6
             ' A Variant reads back as Empty.
             Case "vb6variant" : defValue = New VB6Variant()
             Case "string", "stringbuilder6" : defValue = ""
@@ -306,7 +306,7 @@ Friend Module Functions
                   defValue = Activator.CreateInstance(type)
                Else
                   ' create an initialized structure:
-                  defValue = type.InvokeMember(Nothing, BindingFlags.CreateInstance, Nothing, Nothing, New Object() {CType(True, Object)})
+                  defValue = type.InvokeMember(Nothing, BindingFlags.CreateInstance, Nothing, Nothing, udtConstructorArgs)
                End If
          End Select
       End If

@@ -1158,13 +1158,13 @@ Public Module VB6Support
     Public Function IsRecursiveMethodCall6() As Boolean
         ' Get the previous stack frame; if it contains the same method then
         ' it means that the current call is recursive
-        Dim previ As New StackTrace()
+        Dim stack As New StackTrace()
         ' Frame 0 is this function and frame 1 its caller. The caller counts as recursive if its
         ' method appears in any deeper frame, so recursion through other methods also returns
         ' True.
-        Dim currentMethod As MethodBase = previ.GetFrame(1).GetMethod()
-        For index As Integer = 2 To previ.FrameCount - 1
-            If currentMethod.Equals(previ.GetFrame(index).GetMethod()) Then
+        Dim currentMethod As MethodBase = stack.GetFrame(1).GetMethod()
+        For index As Integer = 2 To stack.FrameCount - 1
+            If currentMethod.Equals(stack.GetFrame(index).GetMethod()) Then
                 Return True
             End If
         Next

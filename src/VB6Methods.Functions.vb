@@ -112,34 +112,34 @@ Partial Public Module VB6Methods
                 Return CDate6
             End If
             ' try to convert a string with dots, like "10.01.2018" into CDate()
-            Dim text2 As String = ReplaceDots(value)
-            If text2 IsNot Nothing Then
-                If IsDate(text2) Then
-                    Return CDate(text2)
+            Dim withColons As String = ReplaceDots(value)
+            If withColons IsNot Nothing Then
+                If IsDate(withColons) Then
+                    Return CDate(withColons)
                 Else
                     ' The later attempts then work on the colon form.
-                    value = text2
+                    value = withColons
                 End If
             End If
         End If
         ' try reversing day and month
-        Dim text3 As String = ReverseDayMonth(value)
-        If text3 IsNot Nothing AndAlso IsDate(text3) Then
-            Return CDate(text3)
+        Dim reordered As String = ReverseDayMonth(value)
+        If reordered IsNot Nothing AndAlso IsDate(reordered) Then
+            Return CDate(reordered)
         End If
         ' try reversing year with month-day, i.e. ISO format
-        text3 = ReverseYearMonthDay(value)
-        If text3 IsNot Nothing AndAlso IsDate(text3) Then
-            Return CDate(text3)
+        reordered = ReverseYearMonthDay(value)
+        If reordered IsNot Nothing AndAlso IsDate(reordered) Then
+            Return CDate(reordered)
         End If
         ' Numbers are OLE date serials counted from 1899-12-30: 1.5 gives 1899-12-31 12:00 and
         ' -1 gives 1899-12-29. Non-numeric input is reported as a type mismatch.
         If Not IsNumeric(value) Then
             VB6Errors.TypeMismatch(Nothing)
-            Return New Date(1899, 12, 30)
+            Return EmptyDate6
         Else
             Dim days As Double = CDbl(value)
-            Return New Date(1899, 12, 30).AddDays(days)
+            Return EmptyDate6.AddDays(days)
         End If
     End Function
 
@@ -362,7 +362,7 @@ Partial Public Module VB6Methods
             Return True
         ElseIf TypeOf value Is String Then
             ' try to convert a string with month names like "Fri, Oct 23, 1998"
-            If IsDateWithMonthNames(value, New DateTime(1899, 12, 30)) Then
+            If IsDateWithMonthNames(value, EmptyDate6) Then
                 Return True
             End If
             ' try to convert a string with dots, like "10.01.2018"

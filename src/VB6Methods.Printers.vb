@@ -1,6 +1,3 @@
-Imports System.Drawing.Printing
-Imports System.Windows.Forms
-Imports Drawing = System.Drawing
 Imports VB = Microsoft.VisualBasic
 
 Partial Public Module VB6Methods
