@@ -255,8 +255,7 @@ Public Module VB6ArrayMethods
 			Dim vb6Var As VB6Variant = DirectCast(arr, VB6Variant)
 			Dim innerValue As Object = vb6Var.Value
 			EraseArray(innerValue)
-			Dim newVar As New VB6Variant(innerValue, vb6Var.VarType)
-			arr = newVar
+			arr = New VB6Variant(innerValue, vb6Var.VarType)
 		Else
 			VB6Errors.TypeMismatch(Nothing)
 		End If
@@ -679,10 +678,7 @@ Public Module VB6ArrayMethods
 				For j2 As Integer = 0 To source.GetUpperBound(1)
 					For k2 As Integer = 0 To Math.Min(source.GetUpperBound(2), newArray.GetUpperBound(2))
 						For l2 As Integer = 0 To Math.Min(source.GetUpperBound(3), newArray.GetUpperBound(3))
-							Dim sourceIndices As Integer() = {i2, j2, k2, l2}
-							Dim item As Object = source.GetValue(sourceIndices)
-							Dim targetIndices As Integer() = {i2, j2, k2, l2}
-							newArray.SetValue(item, targetIndices)
+							newArray.SetValue(source.GetValue(i2, j2, k2, l2), i2, j2, k2, l2)
 						Next
 					Next
 				Next

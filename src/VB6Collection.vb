@@ -151,13 +151,11 @@ Public Class VB6Collection(Of T)
     Public Sub AddRange(ByVal values As System.Collections.Generic.IEnumerable(Of T), Optional ByVal keys As System.Collections.Generic.IEnumerable(Of String) = Nothing)
         'When keys are specified, the process stops at the shortest array
         Dim v As IEnumerator(Of T) = Nothing
-        Dim kv As IEnumerator(Of T) = Nothing
         If keys IsNot Nothing Then
             Using k As IEnumerator(Of String) = keys.GetEnumerator(), vk As IEnumerator(Of T) = values.GetEnumerator()
-                kv = vk
-                While kv.MoveNext
+                While vk.MoveNext
                     If k.MoveNext Then
-                        Me.Add(kv.Current, k.Current)
+                        Me.Add(vk.Current, k.Current)
                     Else
                         Exit Sub
                     End If
@@ -237,10 +235,10 @@ Public Class VB6Collection(Of T)
             For i = FirstInvalidIndex To Keys.Count
                 ' Rewrites the cached position of each key from FirstInvalidIndex to the end, so
                 ' no stale position is left behind. Keyless slots are skipped.
-                Dim Key1 As String = Keys(i - 1)
-                If Key1 Is Nothing Then Continue For
-                Indices(Key1) = i
-                If String.Equals(key, Key1, StringComparison.InvariantCultureIgnoreCase) Then index = i
+                Dim cachedKey As String = Keys(i - 1)
+                If cachedKey Is Nothing Then Continue For
+                Indices(cachedKey) = i
+                If String.Equals(key, cachedKey, StringComparison.InvariantCultureIgnoreCase) Then index = i
             Next
             FirstInvalidIndex = Integer.MaxValue
         End If
