@@ -79,10 +79,10 @@ Public Class VB6File
     Public ReadOnly Property ShortName As String
         Get
             EnsureFileIsValid()
-            Dim p As String = ""
-            Dim n As String = ""
-            FsoHelpers.ExtractPathAndFileName(ShortPath, p, n)
-            Return n
+            Dim folder As String = ""
+            Dim name As String = ""
+            FsoHelpers.ExtractPathAndFileName(ShortPath, folder, name)
+            Return name
         End Get
     End Property
 

@@ -380,10 +380,10 @@ Public Module VB6FileMethods
             fs.Value = tmp
 
         ElseIf vt.Equals(GetType(VB6Variant)) Then
-            Dim theVVal As VB6Variant = DirectCast(If(value, tmpVar), VB6Variant)
-            Dim theValue As Object = theVVal.Value
-            FileSystem.FileGetObject(fileNumber, theValue, recordNumber)
-            value = New VB6Variant(theValue)
+            Dim storedVariant As VB6Variant = DirectCast(If(value, tmpVar), VB6Variant)
+            Dim innerValue As Object = storedVariant.Value
+            FileSystem.FileGetObject(fileNumber, innerValue, recordNumber)
+            value = New VB6Variant(innerValue)
 
         ElseIf vt.IsArray Then
             Dim theArray As Array = value

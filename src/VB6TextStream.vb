@@ -62,7 +62,7 @@ Public Class VB6TextStream
 
     Private Sub CreateStreamReaderAndWriter(ioMode As Scripting.IOMode, Optional unicode As Boolean = False)
         ' Unicode means UTF-16; otherwise the system's default ANSI code page is used.
-        Dim textEncoding As System.Text.Encoding = DorteTia.VB6Library.Functions.IIf(Of System.Text.Encoding)(unicode, System.Text.Encoding.Unicode, System.Text.Encoding.Default)
+        Dim textEncoding As System.Text.Encoding = Functions.IIf(Of System.Text.Encoding)(unicode, System.Text.Encoding.Unicode, System.Text.Encoding.Default)
         ' Appending and writing both get a writer; only ForReading gets a reader.
         If ioMode <> Scripting.IOMode.ForReading Then
             m_StreamWriter = New StreamWriter(m_FileStream, textEncoding) With { .AutoFlush = True }
@@ -85,7 +85,7 @@ Public Class VB6TextStream
         CreateStreamReaderAndWriter(Scripting.IOMode.ForWriting, unicode)
     End Sub
 
-    Private disposedValue As Boolean = False ' Erkennt überflüssige Aufrufe.
+    Private disposedValue As Boolean = False ' Detects redundant calls.
 
     ' IDisposable
     Protected Overridable Sub Dispose(disposing As Boolean)
@@ -96,9 +96,9 @@ Public Class VB6TextStream
         Me.disposedValue = True
     End Sub
 
-    ' Dieser Code wird von Visual Basic hinzugefügt, um das Dispose-Muster richtig zu implementieren.
+    ' Added by Visual Basic to implement the Dispose pattern correctly.
     Public Sub Dispose() Implements IDisposable.Dispose
-        ' Füge oben stehenden Code zum Bereinigen in der Dispose(disposing As Boolean)-Routine ein.
+        ' Put cleanup code in Dispose(disposing As Boolean) above.
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub
