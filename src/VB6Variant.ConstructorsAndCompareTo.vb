@@ -81,19 +81,19 @@ Partial Public Structure VB6Variant
     End Sub
 
     Private Sub New(b As Boolean)
-        Me.Type = VariantType.Boolean : Me.Value = CBool(b)
+        Me.Type = VariantType.Boolean : Me.Value = b
     End Sub
 
     Private Sub New(b As Byte)
-        Me.Type = VariantType.[Byte] : Me.Value = CByte(b)
+        Me.Type = VariantType.[Byte] : Me.Value = b
     End Sub
 
     Private Sub New(c As Char)
-        Me.Type = VariantType.[Char] : Me.Value = DirectCast(c, Char)
+        Me.Type = VariantType.[Char] : Me.Value = c
     End Sub
     ' Short
     Private Sub New(s As Short)
-        Me.Type = VariantType.[Short] : Me.Value = CShort(s)
+        Me.Type = VariantType.[Short] : Me.Value = s
     End Sub
     ' Integer
     Private Sub New(i As Integer)
@@ -500,7 +500,7 @@ Partial Public Structure VB6Variant
     Public Function CompareTo(obj As Object) As VB6Variant
         Dim var As VB6Variant = Nothing
 
-        If (TryCastToVB6Variant(obj, var)) Then Return CompareTo(DirectCast(var, VB6Variant))
+        If (TryCastToVB6Variant(obj, var)) Then Return CompareTo(var)
 
         ' Conversion to a holder is tried first, so this Null check applies only to plain objects.
         ' Anything that is not a String or Char is forced through CDbl6.
