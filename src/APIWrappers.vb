@@ -58,12 +58,11 @@ Friend Module APIWrappers
       If Regex.IsMatch(path, "^\w:$") Then path += "\"
 
       Dim SerialNum As Integer
-      Dim res As Boolean
-      Dim res1 As Integer
-      Dim res2 As Integer
+      Dim maximumComponentLength As Integer
+      Dim fileSystemFlags As Integer
       ' The Boolean result is not checked. SerialNum starts at 0 and is returned as the call
       ' leaves it.
-      res = GetVolumeInformation(path, Nothing, 256, SerialNum, res1, res2, Nothing, 256)
+      GetVolumeInformation(path, Nothing, 256, SerialNum, maximumComponentLength, fileSystemFlags, Nothing, 256)
       Return SerialNum
    End Function
 

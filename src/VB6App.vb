@@ -18,7 +18,7 @@ Public Class VB6App
     ''' These are Shared, so the previous-instance check runs once per process and every VB6App
     ''' reports the same PrevInstance.
     ''' </summary>
-    Private Shared m_PrevInstaceIsValid As Boolean
+    Private Shared m_PrevInstanceIsValid As Boolean
     Private Shared m_PrevInstance As Boolean
 
     Public ReadOnly Property Comments As String
@@ -192,8 +192,8 @@ Public Class VB6App
         Me.New()
         m_ClientAssembly = clientAssembly
         m_Info = info
-        If (Not m_PrevInstaceIsValid) Then
-            m_PrevInstaceIsValid = True
+        If (Not m_PrevInstanceIsValid) Then
+            m_PrevInstanceIsValid = True
             Dim created As Boolean = False
             ' Colons and backslashes are stripped because a backslash in a kernel object name
             ' marks a namespace prefix. A directory X:\Bin with EXEName Tool gives

@@ -145,8 +145,7 @@ Public Class VB6AppTrace
     End Function
     Private Function GetParamText(ParamArray args() As Object) As String
         Dim buffer As String = ""
-        For Each it As Object In args
-            Dim parm As Object = it
+        For Each parm As Object In args
             If (Len(buffer) > 0) Then
                 buffer = buffer & ", "
             End If

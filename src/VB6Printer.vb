@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Drawing.Printing
-Imports DorteTia.VB6Library.VB6Constants
 
 ''' <summary>
 ''' Represents a printer.
@@ -247,8 +246,8 @@ Public Class VB6Printer
     '''<summary>
     ''' Converts a VB6Variant object into a VB6Printer object.
     '''</summary>
-    Public Shared Widening Operator CType(ByVal [var] As VB6Variant) As VB6Printer
-        Return VB6Variant.ConvertToType(Of VB6Printer)([var])
+    Public Shared Widening Operator CType(ByVal var As VB6Variant) As VB6Printer
+        Return VB6Variant.ConvertToType(Of VB6Printer)(var)
     End Operator
 
     '''<summary>
@@ -297,8 +296,7 @@ Public Class VB6Printer
     Public Function ScaleX(w As Single, Optional fromScale As Integer = MISSINGVAL, _
        Optional toScale As Integer = MISSINGVAL) As Single
         ' Scale arguments left out are passed on as -32768, which marks them as not given.
-        Dim ret As Single = PrinterObject.ScaleX(w, fromScale, toScale)
-        Return ret
+        Return PrinterObject.ScaleX(w, fromScale, toScale)
     End Function
 
     '''<summary>
@@ -307,8 +305,7 @@ Public Class VB6Printer
     Public Function ScaleY(h As Single, Optional fromScale As Integer = MISSINGVAL, _
        Optional toScale As Integer = MISSINGVAL) As Single
         ' Scale arguments left out are passed on as -32768, which marks them as not given.
-        Dim ret As Single = PrinterObject.ScaleY(h, fromScale, toScale)
-        Return ret
+        Return PrinterObject.ScaleY(h, fromScale, toScale)
     End Function
 
     '''<summary>
@@ -326,8 +323,7 @@ Public Class VB6Printer
     ''' Font.
     '''</summary>
     Public Function TextHeight(str As String) As Single
-        Dim ret As Single = PrinterObject.TextHeight(str)
-        Return ret
+        Return PrinterObject.TextHeight(str)
     End Function
 
     '''<summary>
@@ -335,8 +331,7 @@ Public Class VB6Printer
     ''' the object's Font.
     '''</summary>
     Public Function TextWidth(str As String) As Single
-        Dim ret As Single = PrinterObject.TextWidth(str)
-        Return ret
+        Return PrinterObject.TextWidth(str)
     End Function
 
 End Class
@@ -374,8 +369,8 @@ Public Class VB6Printers
     '''<summary>
     ''' Converts a VB6Variant object into a VB6Printers object.
     '''</summary>
-    Public Shared Widening Operator CType(ByVal [var] As VB6Variant) As VB6Printers
-        Return VB6Variant.ConvertToType(Of VB6Printers)([var])
+    Public Shared Widening Operator CType(ByVal var As VB6Variant) As VB6Printers
+        Return VB6Variant.ConvertToType(Of VB6Printers)(var)
     End Operator
 
     '''<summary>

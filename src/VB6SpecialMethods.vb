@@ -314,7 +314,7 @@ Public Module VB6SpecialMethods
                 ElseIf type.Equals(GetType(Boolean)) Then
                     Return False
                 ElseIf type.Equals(GetType(Date)) Then
-                    Return DateSerial(1899, 12, 30)
+                    Return EmptyDate6
                 Else
                     Return GetDefaultMember6(obj, args)
                 End If
@@ -461,25 +461,25 @@ Public Module VB6SpecialMethods
             Return members(0)
         End If
         ' no default member; see whether the DefaultPropertyAttribute has been applied
-        Dim attr2 = GetCustomAttribute(Of ComponentModel.DefaultPropertyAttribute)(type)
-        If attr2 IsNot Nothing Then
-            Return type.GetProperty(attr2.Name)
+        Dim defaultPropertyAttr = GetCustomAttribute(Of ComponentModel.DefaultPropertyAttribute)(type)
+        If defaultPropertyAttr IsNot Nothing Then
+            Return type.GetProperty(defaultPropertyAttr.Name)
         End If
 
         ' last attempt: scan all methods or properties decorated with DispIdAttribute = 0
-        Dim attr3 As Runtime.InteropServices.DispIdAttribute = Nothing
+        Dim dispIdAttr As Runtime.InteropServices.DispIdAttribute = Nothing
         Dim properties = type.GetProperties()
         ' A nonzero Length converts to True here. Properties are scanned before methods.
         ' DispId 0 is the COM DISPID_VALUE default member.
         If properties.Length Then
             For Each mbr As MemberInfo In properties
-                If TryGetCustomAttribute(mbr, attr3) AndAlso attr3.Value = 0 Then Return mbr
+                If TryGetCustomAttribute(mbr, dispIdAttr) AndAlso dispIdAttr.Value = 0 Then Return mbr
             Next
         End If
         Dim methods = type.GetMethods()
         If methods.Count Then
             For Each mbr As MemberInfo In methods
-                If TryGetCustomAttribute(mbr, attr3) AndAlso attr3.Value = 0 Then Return mbr
+                If TryGetCustomAttribute(mbr, dispIdAttr) AndAlso dispIdAttr.Value = 0 Then Return mbr
             Next
         End If
 

@@ -639,7 +639,7 @@ Public Class VB6Utils
                 Dim dateValue = VB6Methods.CDate6(outValue)
                 ' Only exactly 12/30/1899 00:00 prints as a time. Any other midnight prints as a
                 ' short date, and other values keep their full text.
-                If dateValue = #12/30/1899# Then
+                If dateValue = EmptyDate6 Then
                     outValue = dateValue.ToLongTimeString()
                 ElseIf dateValue.TimeOfDay.TotalMilliseconds() = 0 Then
                     outValue = dateValue.ToShortDateString()
