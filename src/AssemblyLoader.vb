@@ -81,12 +81,7 @@ Public Class AssemblyLoader
    ''' One map serves every thread, so a location recorded on one thread is seen on another and an
    ''' assembly loaded there is reused.
    ''' </summary>
-   Private Shared ReadOnly m_AssemblyInfos As New Concurrent.ConcurrentDictionary(Of Assembly, String)
-   Private Shared ReadOnly Property AssemblyInfos As Concurrent.ConcurrentDictionary(Of Assembly, String)
-      Get
-         Return m_AssemblyInfos
-      End Get
-   End Property
+   Private Shared ReadOnly AssemblyInfos As New Concurrent.ConcurrentDictionary(Of Assembly, String)
 
    ''' <summary>
    ''' Reuses an assembly already recorded for this file, because every load from
